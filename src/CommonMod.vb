@@ -81,6 +81,41 @@ Module CommonMod
         Win7_Embedded = 4
     End Enum
 
+    Public Enum SEVERITY
+        Info = 0
+    End Enum
+
+    Public Enum RMessageIcon
+        Information = 0
+    End Enum
+
+    'FunPriDisplayMessage's code for an error
+    Public Const ERROR_MESSAGE As Integer = 2
+
+    Public Enum ENUM_ASCII
+        Chars_BackSpace = 8
+        Chars_ENTER = 13
+        Chars_space = 32
+        Chars_0 = 48
+        Chars_9 = 57
+        Chars_Cap_A = 65
+        Chars_Cap_Z = 90
+        Chars_Small_a = 97
+        Chars_Small_z = 122
+    End Enum
+
+    Public Enum ENUM_OS_VERSION
+        OS_VERSION_WIN7 = 4
+    End Enum
+
+    Public Enum enumGender
+        MALE = 0
+        FEMALE = 1
+        OTHERS = 2
+        TRANSGENDER = 3
+        ALL = 9
+    End Enum
+
     Public Enum enCurveType
         Linear = 1
         TwoPoint = 2

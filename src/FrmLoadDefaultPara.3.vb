@@ -491,6 +491,11 @@ Partial Public Class FrmLoadDefaultPara
 
         Return BlnLocFlgReturn
     End Function
+
+    'A volume is numeric and not negative
+    Private Function FunPriValidVol(ByVal StrLocVolume As String) As Boolean
+        Return IsNumeric(StrLocVolume) AndAlso Val(StrLocVolume) >= 0
+    End Function
 #End Region
 
 End Class

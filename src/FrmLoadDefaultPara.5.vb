@@ -60,8 +60,8 @@ Partial Public Class FrmLoadDefaultPara
                     Case "TestCode"
                     Case "TestName"
                         ' TestName is the one name that rejects instead of repairing. It must be
-                        ' non-empty, at most 5 characters, not "SI", and must pass FunPriStrValid.
-                        If strLocXMLFieldValue = "" Or strLocXMLFieldValue.Length > 5 Or strLocXMLFieldValue = "SI" Or Not FunPriStrValid(strLocXMLFieldValue) Then
+                        ' non-empty, at most 5 characters, not "SI", and must pass FunPriStrValidUpload.
+                        If strLocXMLFieldValue = "" Or strLocXMLFieldValue.Length > 5 Or strLocXMLFieldValue = "SI" Or Not FunPriStrValidUpload(strLocXMLFieldValue) Then
                             FunPriDisplayMessage(strLocErrMsg & strLocFieldName, 0)
                             Return False
                         End If
@@ -73,10 +73,10 @@ Partial Public Class FrmLoadDefaultPara
                         End If
                     Case "TestHostName"
                         ' An empty or invalid host name is replaced by TestName. That fallback is
-                        ' only used if TestName itself passes FunPriStrValid. The result is cut to
+                        ' only used if TestName itself passes FunPriStrValidUpload. The result is cut to
                         ' 5 characters.
-                        If (strLocXMLFieldValue = "" Or Not FunPriStrValid(strLocXMLFieldValue)) Then
-                            If Not FunPriStrValid(dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("TestName")) Then
+                        If (strLocXMLFieldValue = "" Or Not FunPriStrValidUpload(strLocXMLFieldValue)) Then
+                            If Not FunPriStrValidUpload(dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("TestName")) Then
                                 FunPriDisplayMessage(strLocErrMsg & "TestName", 0)
                                 Return False
                             Else

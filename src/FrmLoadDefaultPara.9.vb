@@ -254,7 +254,7 @@ Partial Public Class FrmLoadDefaultPara
                                 SPRParaArray(8) = New SqlParameter("@NumLocBufferMin", NumLocBufferMin)
                                 SPRParaArray(9) = New SqlParameter("@NumLocBufferMax", NumLocBufferMax)
                                 SPRParaArray(10) = New SqlParameter("@NumLocPanicMin", NumLocPanicMin)
-                                SPRParaArray(11) = New SqlParameter("@NumLocPanicMax", NumLocPanicMin)
+                                SPRParaArray(11) = New SqlParameter("@NumLocPanicMax", NumLocPanicMax)
                                 SPRParaArray(12) = New SqlParameter("@IntLocModifiedBy", IntPubPersonCode)
                                 ClsDB_OFFLINE.FunPubExecuteStoredProc("StpInsertTestReferenceRange", SPRParaArray)
                                 ' A non-zero @IntLocErr stops the whole import and returns False.

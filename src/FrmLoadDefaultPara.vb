@@ -65,6 +65,7 @@ Partial Public Class FrmLoadDefaultPara
             End If
             lblVersionNo.Text = "Ver : " & Application.ProductVersion
             Call FunPubSetSytemVariables()
+            IntPriR2DispensingCycle = ObjPubStructSysParameter.IntPubR2DispensingCycle
             Call FunPubDefineConsTypes()
 
             'Initialisation the BackColor properties to handle both 3.5 and 6.1 application
