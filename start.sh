@@ -3,8 +3,8 @@
 # ./start.sh --fresh starts the stand-in from a new database. Without a display the program runs under Xvfb on :99.
 set -e
 cd "$(dirname "$0")"
-dotnet build stubs/SqlServer -nologo -v q
-dotnet build src -nologo -v q
+dotnet build stubs/SqlServer -nologo -v q -clp:ErrorsOnly
+dotnet build src -nologo -v q -clp:ErrorsOnly
 if ! (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null; then
     dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll "$@" &
     for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.2; done

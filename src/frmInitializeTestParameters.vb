@@ -95,13 +95,13 @@ Public Class FrmInitializeTestParameters
                 Try
                     Dim strTestName As String = ""
                     ' Get Test short name from file name
-                    strTestName = fiCurrFile.ToString.Replace("TestParam_", "")
+                    strTestName = fiCurrFile.Name.Replace("TestParam_", "")
                     strTestName = strTestName.Replace(".ENC", "")
                     ' A name that reduces to blank, such as "TestParam_.ENC", is skipped.
                     If strTestName.Trim() <> "" Then
                         Dim drCurrRow As DataRow = dtvTempTblStruc.NewRow()
                         drCurrRow.Item("TestShortName") = strTestName
-                        drCurrRow.Item("EncFileName") = fiCurrFile.ToString()
+                        drCurrRow.Item("EncFileName") = fiCurrFile.Name
                         dtvTempTblStruc.Rows.Add(drCurrRow)
                         ChkListTests.DataSource = dtvTempTblStruc
                         ChkListTests.DisplayMember = "TestShortName"
@@ -195,9 +195,10 @@ Public Class FrmInitializeTestParameters
             Else
                 Me.Tag = strTestFiles
             End If
-            Me.Hide()
+            ' Ending the dialog through DialogResult, not Hide, re-enables the owner under Mono as well.
+            Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Catch ex As Exception
-            ' Hide leaves the form undisposed so the caller can still read Tag afterwards. Cancel
+            ' Ending the dialog leaves the form undisposed so the caller can still read Tag afterwards. Cancel
             ' never sets Tag, while declining the upload prompt sets it to an empty string.
             ErrorLog(ex, "CmdOk_Click", False)
         End Try

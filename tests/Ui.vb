@@ -5,13 +5,49 @@ Imports System.Reflection
 ''' from a timer that keeps ticking inside the program's modal dialogs.
 ''' </summary>
 Friend Class Ui
-    Implements IDisposable
 
     Private ReadOnly Steps As New Queue(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form)))
     Private WithEvents Clock As New Timer With {.Interval = 200}
     Public ReadOnly Messages As New List(Of String)
+    Private LastStep As DateTime = DateTime.Now
+    ''' <summary>Set when a window never came: the program is then closed so that the test can fail.</summary>
+    Public TimedOut As Boolean
 
-    Public Sub New()
+    Private Shared ReadOnly Work As New Concurrent.BlockingCollection(Of Action)
+
+    ''' <summary>Runs Body on the one thread that all the tests' windows live on, as Windows Forms wants.</summary>
+    Public Shared Sub OnUiThread(ByVal Body As Action)
+        SyncLock Work
+            If Worker Is Nothing Then
+                Worker = New Threading.Thread(Sub()
+                                                  For Each Item As Action In Work.GetConsumingEnumerable()
+                                                      Item()
+                                                  Next
+                                              End Sub)
+                Worker.IsBackground = True
+                Worker.SetApartmentState(Threading.ApartmentState.STA)
+                Worker.Start()
+            End If
+        End SyncLock
+        Dim Failure As Exception = Nothing
+        Using Done As New Threading.ManualResetEventSlim()
+            Work.Add(Sub()
+                         Try
+                             Body()
+                         Catch ex As Exception
+                             Failure = ex
+                         Finally
+                             Done.Set()
+                         End Try
+                     End Sub)
+            Done.Wait()
+        End Using
+        If Failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(Failure).Throw()
+    End Sub
+
+    Private Shared Worker As Threading.Thread
+
+    Private Sub New()
         Clock.Start()
     End Sub
 
@@ -32,10 +68,17 @@ Friend Class Ui
         For Each Window As Form In Application.OpenForms.Cast(Of Form).ToList()
             If MessageText(Window) <> "" AndAlso Not Messages.Contains(MessageText(Window)) Then Messages.Add(MessageText(Window))
             If Steps.Count > 0 AndAlso Window.Visible AndAlso Steps.Peek().Key(Window) Then
-                Steps.Dequeue().Value.Invoke(Window)
+                LastStep = DateTime.Now
+                ' Posted, so that this tick ends first: Mono's timer does not tick again while a Tick handler runs.
+                Dim Act As Action(Of Form) = Steps.Dequeue().Value
+                Window.BeginInvoke(Sub() Act(Window))
                 Exit For
             End If
         Next
+        If Steps.Count > 0 AndAlso (DateTime.Now - LastStep).TotalSeconds > 60 AndAlso Not TimedOut Then
+            TimedOut = True
+            Application.Exit()
+        End If
     End Sub
 
     ''' <summary>The text of a message box (Mono draws it itself), else "".</summary>
@@ -53,7 +96,32 @@ Friend Class Ui
         Return Parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(AllControls(c)))
     End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Clock.Dispose()
-    End Sub
+    ''' <summary>
+    ''' Runs the program's main window on the UI thread until the steps that Setup gives close it; the first
+    ''' run is the program's own start (Sub Main), later ones open the main window again as Main does.
+    ''' </summary>
+    Public Shared Function Drive(ByVal Setup As Action(Of Ui)) As Ui
+        Dim Driver As Ui = Nothing
+        OnUiThread(Sub()
+                       Driver = New Ui()
+                       Try
+                           Setup(Driver)
+                           If ClsDB_OFFLINE Is Nothing Then
+                               ModInterfacing.Main()
+                           Else
+                               Application.Run(New FrmLoadDefaultPara)
+                           End If
+                       Finally
+                           Driver.Clock.Dispose()
+                       End Try
+                   End Sub)
+        Assert.False(Driver.TimedOut, "A window that the test waited for did not come; messages: " & String.Join(" | ", Driver.Messages))
+        Return Driver
+    End Function
+
+    ''' <summary>The message panel's lines, oldest first, without their numbers.</summary>
+    Public Shared Function Panel(ByVal Main As FrmLoadDefaultPara) As List(Of String)
+        Return Main.LvwErrorList.Items.Cast(Of ListViewItem).Reverse().Select(Function(i) i.SubItems(1).Text).ToList()
+    End Function
+
 End Class

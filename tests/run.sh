@@ -3,8 +3,8 @@
 # and runs the tests with the xunit console runner under Mono and Xvfb.
 set -e
 cd "$(dirname "$0")/.."
-dotnet build stubs/SqlServer -nologo -v q
-dotnet build tests -nologo -v q
+dotnet build stubs/SqlServer -nologo -v q -clp:ErrorsOnly
+dotnet build tests -nologo -v q -clp:ErrorsOnly
 pkill -f SqlServer.dll && sleep 1 || true
 dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll --fresh > tests/bin/sqlserver.log 2>&1 &
 server=$!

@@ -94,6 +94,7 @@ Partial Public Class Session
     Private BlnPriInTransaction As Boolean
     Private ObjPriScopeIdentity As Object
     Private ReadOnly HstPriViews As New HashSet(Of String)
+    Private StrPriLastSql As String = ""
     Private ReadOnly DicPriBitColumns As New Dictionary(Of String, List(Of String))(StringComparer.OrdinalIgnoreCase)
 
     ''' <summary>The variables of one batch or procedure call.</summary>
@@ -160,10 +161,15 @@ Partial Public Class Session
             RunScript(StrSql, New Frame())
             WriteDone(0, 0)
         Catch ex As Exception
-            WriteError(If(TypeOf ex Is SqlError, CType(ex, SqlError).Number, 50000), 16, ex.Message)
+            WriteError(If(TypeOf ex Is SqlError, CType(ex, SqlError).Number, 50000), 16, ErrorText(ex))
             WriteDone(2, 0)
         End Try
     End Sub
+
+    ''' <summary>The error's message; a SQLite error also names the statement it ran.</summary>
+    Private Function ErrorText(ByVal ex As Exception) As String
+        Return If(TypeOf ex Is SqliteException, ex.Message & " [" & StrPriLastSql.Trim() & "]", ex.Message)
+    End Function
 
     Public Sub RunScript(ByVal StrSql As String, ByVal ObjFrame As Frame)
         For Each ObjBatch As TSqlBatch In Parse(StrSql).Batches
@@ -396,7 +402,10 @@ Partial Public Class Session
 
     Private Function IsTrue(ByVal ObjPredicate As BooleanExpression, ByVal ObjFrame As Frame) As Boolean
         Dim LstVars As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-        Using ObjCmd As SqliteCommand = NewCommand("SELECT CASE WHEN " & Translate(ObjPredicate, LstVars) & " THEN 1 ELSE 0 END", LstVars, ObjFrame)
+        Dim StrPredicate As String = Translate(ObjPredicate, LstVars)
+        ' An IF's EXISTS predicate begins at its parenthesis, without the keyword.
+        If TypeOf ObjPredicate Is ExistsPredicate AndAlso ObjPredicate.ScriptTokenStream(ObjPredicate.FirstTokenIndex).TokenType <> TSqlTokenType.Exists Then StrPredicate = " EXISTS" & StrPredicate
+        Using ObjCmd As SqliteCommand = NewCommand("SELECT CASE WHEN " & StrPredicate & " THEN 1 ELSE 0 END", LstVars, ObjFrame)
             Return CLng(ObjCmd.ExecuteScalar()) = 1
         End Using
     End Function
@@ -414,6 +423,7 @@ Partial Public Class Session
         PrepareViews()
         Dim ObjCmd As SqliteCommand = ObjPriDb.CreateCommand()
         ObjCmd.CommandText = StrSql
+        StrPriLastSql = StrSql
         For Each StrVar As String In LstVars
             If Not ObjFrame.Types.ContainsKey(StrVar) Then Throw New SqlError(137, "Must declare the scalar variable """ & StrVar & """.")
             Dim ObjValue As Object = ObjFrame.Values(StrVar)
@@ -468,6 +478,10 @@ Partial Public Class Session
                     ObjText.Append(" @v_").Append(ObjToken.Text.Substring(1).ToLowerInvariant())
                 Case TSqlTokenType.Delete
                     ObjText.Append(If(LstTokens(IntNext).TokenType = TSqlTokenType.From, " DELETE", " DELETE FROM"))
+                Case TSqlTokenType.LessThan, TSqlTokenType.GreaterThan, TSqlTokenType.EqualsSign, TSqlTokenType.Bang
+                    ' <>, >=, <= and != come as two tokens; they stay together.
+                    If Not ObjText.ToString().EndsWith("<") AndAlso Not ObjText.ToString().EndsWith(">") AndAlso Not ObjText.ToString().EndsWith("!") OrElse IsTrivia(LstTokens(IntToken - 1)) Then ObjText.Append(" ")
+                    ObjText.Append(ObjToken.Text)
                 Case Else
                     ObjText.Append(" ").Append(ObjToken.Text)
             End Select

@@ -243,7 +243,7 @@ Partial Public Class Session
                 Next
                 WriteDone(0, 0, &HFE)
             Catch ex As Exception
-                WriteError(If(TypeOf ex Is SqlError, CType(ex, SqlError).Number, 50000), 16, ex.Message, StrProc)
+                WriteError(If(TypeOf ex Is SqlError, CType(ex, SqlError).Number, 50000), 16, ErrorText(ex), StrProc)
                 WriteDone(2, 0, &HFE)
             End Try
         Loop
