@@ -119,6 +119,34 @@ Friend Class Ui
         Return Driver
     End Function
 
+    ''' <summary>Runs Body on the shown main window, then exits; a failure in Body fails the test.</summary>
+    Public Shared Sub WithMainWindow(ByVal Body As Action(Of FrmLoadDefaultPara))
+        Dim Failure As Exception = Nothing
+        Drive(Sub(Driver) Driver.OnWindow(Of FrmLoadDefaultPara)(Sub(f)
+                                                                    Try
+                                                                        Body(f)
+                                                                    Catch ex As Exception
+                                                                        Failure = ex
+                                                                    End Try
+                                                                    f.BtnExit.PerformClick()
+                                                                End Sub))
+        If Failure IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(Failure).Throw()
+    End Sub
+
+    ''' <summary>Calls one of the main window's private methods.</summary>
+    Public Shared Function CallPrivate(ByVal Main As FrmLoadDefaultPara, ByVal Name As String, ParamArray Args As Object()) As Object
+        Dim Method As MethodInfo = GetType(FrmLoadDefaultPara).GetMethods(BindingFlags.NonPublic Or BindingFlags.Instance).First(Function(m) m.Name = Name AndAlso m.GetParameters().Length = Args.Length)
+        Return Method.Invoke(Main, Args)
+    End Function
+
+    ''' <summary>Mono's file dialog: the path typed into its file name box, then Open.</summary>
+    Public Sub OnOpenFile(ByVal FilePath As String)
+        OnWindow(Function(w) w.Text.Contains("Select File to Upload Consumable"), Sub(w)
+                                                                                    AllControls(w).OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = FilePath
+                                                                                    Click(w, "Open")
+                                                                                End Sub)
+    End Sub
+
     ''' <summary>The message panel's lines, oldest first, without their numbers.</summary>
     Public Shared Function Panel(ByVal Main As FrmLoadDefaultPara) As List(Of String)
         Return Main.LvwErrorList.Items.Cast(Of ListViewItem).Reverse().Select(Function(i) i.SubItems(1).Text).ToList()

@@ -1,6 +1,6 @@
 Public Class UploadTestTests
     ''' <summary>Folder dialog, selection dialog (All, OK), "Are you sure" and the confirmation dialog, then the panel.</summary>
-    Private Shared Function UploadFolder(ByVal Folder As String, ByVal Confirm As Action(Of FrmUserConfirmation), ParamArray Questions As String()) As List(Of String)
+    Friend Shared Function UploadFolder(ByVal Folder As String, ByVal Confirm As Action(Of FrmUserConfirmation), ParamArray Questions As String()) As List(Of String)
         Dim Lines As List(Of String) = Nothing
         Ui.Drive(Sub(Driver)
             Driver.OnWindow(Of FrmLoadDefaultPara)(Sub(f)
@@ -41,5 +41,45 @@ Public Class UploadTestTests
         Assert.Equal("1", Scalar("SELECT COUNT(*) FROM TblTestVolumesInit WHERE TestCode = " & Code))
         Assert.Equal("3", Scalar("SELECT COUNT(*) FROM TblTestReferenceRanges WHERE TestCode = " & Code))
         Assert.Equal("2", Scalar("SELECT COUNT(*) FROM TblTestRgtUsedMst A INNER JOIN TblConsumableRgtTypeMst B ON A.RID = B.RID INNER JOIN TblConsumable C ON B.ConsumableCode = C.ConsumableCode WHERE C.ReagentCode = 11 AND B.ISValid = 1 AND A.TestCode = " & Code))
+    End Sub
+
+    <Fact>
+    Public Sub UploadTest_ChangedTestWithOverwrite_UpdatesTestInitVolumesAndRangesAndLogsEachChange()
+        Dim Folder As String = NewFolder()
+        Dim Parameters As DataSet = NewTest("MODA", 12)
+        WriteEnc(Folder, Parameters)
+        UploadFolder(Folder, Sub(w) w.BtnYes.PerformClick())
+        Parameters.Tables("T").Rows(0)("TestReplicates") = "2"
+        Parameters.Tables("T").Rows(0)("M2End") = "22"
+        Parameters.Tables("TV").Rows(0)("SampleVolumeNormal") = "4.0"
+        Parameters.Tables("TR").Rows(0)("MinRange") = "75"
+        WriteEnc(Folder, Parameters)
+        Dim Lines As List(Of String) = UploadFolder(Folder, Sub(w)
+                                                                w.ChkOverRef.Checked = True
+                                                                w.ChkOverWeakParam.Checked = True
+                                                                w.BtnYes.PerformClick()
+                                                            End Sub)
+        Assert.Equal({"Test Parameters Upload Started.", "Test Parameters Upload Completed."}, Lines)
+        Dim Code As String = Scalar("SELECT TestCode FROM TblTest WHERE TestName = 'MODA'")
+        Assert.Equal("2", Scalar("SELECT TestReplicates FROM TblTest WHERE TestCode = " & Code))
+        Assert.Equal("22", Scalar("SELECT M2End FROM TblTestInit WHERE TestCode = " & Code))
+        Assert.Equal("4", Scalar("SELECT SampleVolumeNormal FROM TblTestVolumes WHERE TestCode = " & Code))
+        Assert.Equal("4", Scalar("SELECT SampleVolumeNormal FROM TblTestVolumesInit WHERE TestCode = " & Code))
+        Assert.Equal("75", Scalar("SELECT MinRange FROM TblTestReferenceRanges WHERE Gender = 9 AND TestCode = " & Code))
+        Assert.Equal("400", Scalar("SELECT PanicMax FROM TblTestReferenceRanges WHERE Gender = 9 AND TestCode = " & Code))
+        Dim Log As String = File.ReadAllText(strLogDirectory & "\" & StrLocTestParaLogFileName)
+        Assert.Contains("Parameter -- TestReplicates | 1 | 2", Log)
+        Assert.Contains("Parameter -- SampleVolumeNormal | 3 | 4.0", Log)
+        Assert.Contains("Parameter -- MinRange | 70 | 75", Log)
+    End Sub
+
+    <Fact>
+    Public Sub UploadTest_TestDeletedFromTblTest_IsActivatedAgainOnYes()
+        Dim Folder As String = NewFolder()
+        WriteEnc(Folder, NewTest("DELA", 13))
+        UploadFolder(Folder, Sub(w) w.BtnYes.PerformClick())
+        ClsDB_OFFLINE.FunPubInsertUpdateDelete("UPDATE TblTest SET TestValid = 0 WHERE TestName = 'DELA'")
+        UploadFolder(Folder, Sub(w) w.BtnYes.PerformClick(), "DELA Test is Deleted. Do you want to activate and Upload?")
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM TblTest WHERE TestName = 'DELA' AND TestValid = 1"))
     End Sub
 End Class

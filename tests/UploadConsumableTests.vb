@@ -1,0 +1,58 @@
+Public Class UploadConsumableTests
+    Private Shared ReadOnly Columns As String() = {"TestShortName", "ConsumableName", "ConsumableType", "ManufacturerName", "LotNO", "ExpiryDate", "ControlLevel",
+                                                  "ConvUnit", "SIUnit", "ConvValue", "SIValue", "ConvSDValue", "SISDValue", "CVValue"}
+
+    ''' <summary>A consumables file as the program reads it: root NewDataSet, one row per consumable and test.</summary>
+    Friend Shared Function WriteConsumables(ByVal FilePath As String, ParamArray Rows As String()()) As String
+        Dim Data As New DataSet()
+        Dim Table As DataTable = Data.Tables.Add("Table1")
+        For Each Column As String In Columns
+            Table.Columns.Add(Column)
+        Next
+        For Each Row As String() In Rows
+            Table.Rows.Add(Row)
+        Next
+        Data.WriteXml(FilePath)
+        Return FilePath
+    End Function
+
+    Friend Shared Function Row(ByVal Test As String, ByVal Name As String, ByVal Type As String, ByVal Level As String, ByVal Value As String) As String()
+        Return {Test, Name, Type, "Maker", "LOT1", "2027-06-30", Level, "mg/dL", "mmol/L", Value, "5.5", "2.5", "0.1", "0"}
+    End Function
+
+    ''' <summary>The Upload Consumable tab: open dialog, selection dialog (All, OK), then the panel.</summary>
+    Friend Shared Function UploadFile(ByVal FilePath As String) As List(Of String)
+        Dim Lines As List(Of String) = Nothing
+        Ui.Drive(Sub(Driver)
+                     Driver.OnWindow(Of FrmLoadDefaultPara)(Sub(f)
+                                                               f.tcUploadValues.SelectedTab = f.tbpUploadCons
+                                                               f.BtnConsUpload.PerformClick()
+                                                           End Sub)
+                     Driver.OnOpenFile(FilePath)
+                     Driver.OnWindow(Of FrmInitializeTestParameters)(Sub(w)
+                                                                        w.OptAllTests.Checked = True
+                                                                        w.CmdOk.PerformClick()
+                                                                    End Sub)
+                     Driver.OnWindow(Function(w) TypeOf w Is FrmLoadDefaultPara AndAlso Ui.Panel(CType(w, FrmLoadDefaultPara)).Contains("Consumable(s) Upload Completed."),
+                                     Sub(w)
+                                         Lines = Ui.Panel(CType(w, FrmLoadDefaultPara))
+                                         CType(w, FrmLoadDefaultPara).BtnExit.PerformClick()
+                                     End Sub)
+                 End Sub)
+        Return Lines
+    End Function
+
+    <Fact>
+    Public Sub UploadConsumable_ControlCalibratorAndBlank_AreLoadedOnce()
+        Ui.WithMainWindow(Sub(f) ClsDB_OFFLINE.FunPubInsertUpdateDelete("INSERT INTO TblTest (TestName, UnitCode, TestType, TestValid) VALUES ('CONA', 1, '0', 1)"))
+        Dim FilePath As String = WriteConsumables(Path.Combine(NewFolder(), "cons.xml"), Row("CONA", "CtrlOne", "Controls", "1", "100"),
+                                                  Row("CONA", "CalOne", "Calibrator", "0", "150"), Row("CONA", "BlankOne", "Blank", "0", "0"))
+        Assert.Equal({"Consumable(s) Upload Started.", "Consumable(s) Upload Completed."}, UploadFile(FilePath))
+        Dim Code As String = Scalar("SELECT TestCode FROM TblTest WHERE TestName = 'CONA'")
+        Assert.Equal("3", Scalar("SELECT COUNT(*) FROM TblConsumableTestExpiry WHERE TestCode = " & Code))
+        Assert.Equal("2.5", Scalar("SELECT E.SD FROM TblConsumableTestExpiry E INNER JOIN TblConsumableLot L ON L.LotCode = E.LotCode INNER JOIN TblConsumable C ON C.ConsumableCode = L.ConsumableCode WHERE C.ConsumableName = 'CtrlOne' AND C.ConsumableTypeCode = 4"))
+        Assert.Equal("1", Scalar("SELECT COUNT(*) FROM TblConsumableLot L INNER JOIN TblConsumable C ON C.ConsumableCode = L.ConsumableCode WHERE C.ConsumableName = 'CalOne' AND L.LotNo = 'LOT1'"))
+        Assert.Equal(3, UploadFile(FilePath).Where(Function(l) l = "CONA : Value not loaded. Value already present.").Count())
+        Assert.Equal("3", Scalar("SELECT COUNT(*) FROM TblConsumableTestExpiry WHERE TestCode = " & Code))
+    End Sub
+End Class
