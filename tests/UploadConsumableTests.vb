@@ -55,4 +55,46 @@ Public Class UploadConsumableTests
         Assert.Equal(3, UploadFile(FilePath).Where(Function(l) l = "CONA : Value not loaded. Value already present.").Count())
         Assert.Equal("3", Scalar("SELECT COUNT(*) FROM TblConsumableTestExpiry WHERE TestCode = " & Code))
     End Sub
+
+    <Fact>
+    Public Sub UploadConsumable_RejectsEachInvalidRowWithItsMessage()
+        Ui.WithMainWindow(Sub(f) ClsDB_OFFLINE.FunPubInsertUpdateDelete("INSERT INTO TblTest (TestName, UnitCode, TestType, TestValid) VALUES ('CONB', 1, '0', 1)"))
+        Dim OtherUnit As String() = Row("CONB", "CtrlU", "Controls", "1", "100")
+        OtherUnit(7) = "g/L"
+        OtherUnit(8) = "mol/L"
+        Dim BadDate As String() = Row("CONB", "CtrlD", "Controls", "1", "100")
+        BadDate(5) = "31-31-2027"
+        Dim Lines As List(Of String) = UploadFile(WriteConsumables(Path.Combine(NewFolder(), "bad.xml"), Row("NOTE", "CtrlN", "Controls", "1", "100"),
+            Row("CONB", "CtrlT", "Gizmo", "1", "100"), BadDate, Row("CONB", "CtrlL", "Controls", "4", "100"), OtherUnit, Row("CONB", "CtrlV", "Controls", "1", "0.0001"),
+            Row("CONB", "Ctrl-1", "Controls", "1", "100")))
+        Assert.Equal({"Consumable(s) Upload Started.", "NOTE : Value not loaded. Test Not Found.", "CONB : Value not loaded.Consumable TypeGizmo is Not Valid ",
+                      "CONB : Value not loaded. ExpiryDate 31-31-2027 is Not Valid.", "CONB : Value not loaded. Control Level 4 is Not Valid.",
+                      "CONB : Value not loaded. Unit is different.", "CONB : Value not loaded. Target Value should be between 0.001 to 99999.990.",
+                      "CONB : Value not loaded.Consumable Name Ctrl-1 is Not Valid.", "Consumable(s) Upload Completed."}, Lines)
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM TblConsumableTestExpiry E INNER JOIN TblTest T ON T.TestCode = E.TestCode WHERE T.TestName = 'CONB'"))
+    End Sub
+
+    <Theory>
+    <InlineData("cons.txt", "<NewDataSet><Table1><TestShortName>X</TestShortName></Table1></NewDataSet>", "File Selected is Not Valid XML File.Please Select File With Extension .xml")>
+    <InlineData("cons.xml", "<Consumables><Table1><TestShortName>X</TestShortName></Table1></Consumables>", "Invalid File Found.")>
+    <InlineData("cons.xml", "<NewDataSet><Table1>", "Selected File Corrupted.Consumable(s) Upload is Terminated.")>
+    <InlineData("cons.xml", "<NewDataSet><Table1><TestShortName>X</TestShortName></Table1></NewDataSet>", "XML File Format is Invalid.")>
+    Public Sub UploadConsumable_RejectsFilesThatAreNotConsumableLists(ByVal Name As String, ByVal Content As String, ByVal Message As String)
+        Dim FilePath As String = Path.Combine(NewFolder(), Name)
+        File.WriteAllText(FilePath, Content)
+        Dim Lines As List(Of String) = Nothing
+        Ui.Drive(Sub(Driver)
+                     Driver.OnWindow(Of FrmLoadDefaultPara)(Sub(f)
+                                                               f.tcUploadValues.SelectedTab = f.tbpUploadCons
+                                                               f.BtnConsUpload.PerformClick()
+                                                           End Sub)
+                     Driver.OnOpenFile(FilePath)
+                     Driver.OnWindow(Function(w) TypeOf w Is FrmLoadDefaultPara AndAlso CType(w, FrmLoadDefaultPara).LvwErrorList.Items.Count > 0,
+                                     Sub(w)
+                                         Lines = Ui.Panel(CType(w, FrmLoadDefaultPara))
+                                         CType(w, FrmLoadDefaultPara).BtnExit.PerformClick()
+                                     End Sub)
+                 End Sub)
+        Assert.Equal({Message}, Lines)
+    End Sub
 End Class
