@@ -14,5 +14,6 @@ if [ -z "$DISPLAY" ]; then
     export DISPLAY=:99
 fi
 # The runtime is copied under the program's name, so the process has that name (the single-copy check reads it).
-cp "$(readlink -f "$(command -v mono)")" src/bin/Debug/net48/ConsumableManagement
+runtime=$(readlink -f "$(command -v mono)")
+cmp -s "$runtime" src/bin/Debug/net48/ConsumableManagement || cp "$runtime" src/bin/Debug/net48/ConsumableManagement
 cd src/bin/Debug/net48 && MONO_IOMAP=all exec ./ConsumableManagement ConsumableManagement.exe
