@@ -139,8 +139,32 @@ Friend Class Ui
         Return Method.Invoke(Main, Args)
     End Function
 
-    ''' <summary>Mono's file dialog: the path typed into its file name box, then Open.</summary>
-    Public Sub OnOpenFile(ByVal FilePath As String)
+    ''' <summary>The message panel when the program's window met Condition, just before the step clicked Exit.</summary>
+    Public FinalPanel As List(Of String)
+
+    Public Sub ExitWhen(ByVal Condition As Func(Of FrmLoadDefaultPara, Boolean))
+        OnWindow(Function(w) TypeOf w Is FrmLoadDefaultPara AndAlso Condition(CType(w, FrmLoadDefaultPara)),
+                 Sub(w)
+                     FinalPanel = Panel(CType(w, FrmLoadDefaultPara))
+                     CType(w, FrmLoadDefaultPara).BtnExit.PerformClick()
+                 End Sub)
+    End Sub
+
+    ''' <summary>Upload Test, then the folder in Mono's folder dialog.</summary>
+    Public Sub ChooseTestFolder(ByVal Folder As String)
+        OnWindow(Of FrmLoadDefaultPara)(Sub(f)
+                                           f.fbdUploadTest.SelectedPath = Folder
+                                           f.BtnTestUpload.PerformClick()
+                                       End Sub)
+        OnWindow(Function(w) w.Text = "Browse For Folder", Sub(w) Click(w, "OK"))
+    End Sub
+
+    ''' <summary>The Upload Consumable tab's button, then the path typed into Mono's file dialog and Open.</summary>
+    Public Sub ChooseConsumableFile(ByVal FilePath As String)
+        OnWindow(Of FrmLoadDefaultPara)(Sub(f)
+                                           f.tcUploadValues.SelectedTab = f.tbpUploadCons
+                                           f.BtnConsUpload.PerformClick()
+                                       End Sub)
         OnWindow(Function(w) w.Text.Contains("Select File to Upload Consumable"), Sub(w)
                                                                                     AllControls(w).OfType(Of ComboBox).First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown).Text = FilePath
                                                                                     Click(w, "Open")

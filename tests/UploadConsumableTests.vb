@@ -22,24 +22,14 @@ Public Class UploadConsumableTests
 
     ''' <summary>The Upload Consumable tab: open dialog, selection dialog (All, OK), then the panel.</summary>
     Friend Shared Function UploadFile(ByVal FilePath As String) As List(Of String)
-        Dim Lines As List(Of String) = Nothing
-        Ui.Drive(Sub(Driver)
-                     Driver.OnWindow(Of FrmLoadDefaultPara)(Sub(f)
-                                                               f.tcUploadValues.SelectedTab = f.tbpUploadCons
-                                                               f.BtnConsUpload.PerformClick()
-                                                           End Sub)
-                     Driver.OnOpenFile(FilePath)
-                     Driver.OnWindow(Of FrmInitializeTestParameters)(Sub(w)
-                                                                        w.OptAllTests.Checked = True
-                                                                        w.CmdOk.PerformClick()
-                                                                    End Sub)
-                     Driver.OnWindow(Function(w) TypeOf w Is FrmLoadDefaultPara AndAlso Ui.Panel(CType(w, FrmLoadDefaultPara)).Contains("Consumable(s) Upload Completed."),
-                                     Sub(w)
-                                         Lines = Ui.Panel(CType(w, FrmLoadDefaultPara))
-                                         CType(w, FrmLoadDefaultPara).BtnExit.PerformClick()
-                                     End Sub)
-                 End Sub)
-        Return Lines
+        Return Ui.Drive(Sub(Driver)
+                            Driver.ChooseConsumableFile(FilePath)
+                            Driver.OnWindow(Of FrmInitializeTestParameters)(Sub(w)
+                                                                               w.OptAllTests.Checked = True
+                                                                               w.CmdOk.PerformClick()
+                                                                           End Sub)
+                            Driver.ExitWhen(Function(f) Ui.Panel(f).Contains("Consumable(s) Upload Completed."))
+                        End Sub).FinalPanel
     End Function
 
     <Fact>
@@ -82,19 +72,10 @@ Public Class UploadConsumableTests
     Public Sub UploadConsumable_RejectsFilesThatAreNotConsumableLists(ByVal Name As String, ByVal Content As String, ByVal Message As String)
         Dim FilePath As String = Path.Combine(NewFolder(), Name)
         File.WriteAllText(FilePath, Content)
-        Dim Lines As List(Of String) = Nothing
-        Ui.Drive(Sub(Driver)
-                     Driver.OnWindow(Of FrmLoadDefaultPara)(Sub(f)
-                                                               f.tcUploadValues.SelectedTab = f.tbpUploadCons
-                                                               f.BtnConsUpload.PerformClick()
-                                                           End Sub)
-                     Driver.OnOpenFile(FilePath)
-                     Driver.OnWindow(Function(w) TypeOf w Is FrmLoadDefaultPara AndAlso CType(w, FrmLoadDefaultPara).LvwErrorList.Items.Count > 0,
-                                     Sub(w)
-                                         Lines = Ui.Panel(CType(w, FrmLoadDefaultPara))
-                                         CType(w, FrmLoadDefaultPara).BtnExit.PerformClick()
-                                     End Sub)
-                 End Sub)
+        Dim Lines As List(Of String) = Ui.Drive(Sub(Driver)
+                                                    Driver.ChooseConsumableFile(FilePath)
+                                                    Driver.ExitWhen(Function(f) f.LvwErrorList.Items.Count > 0)
+                                                End Sub).FinalPanel
         Assert.Equal({Message}, Lines)
     End Sub
 End Class

@@ -41,29 +41,20 @@ Public Class UploadRuleTests
     Public Sub SelectionAndConfirmationDialogs_NothingTickedIsReported_NoCancelsTheUpload()
         Dim Folder As String = NewFolder()
         WriteEnc(Folder, NewTest("CANA", 23))
-        Dim Lines As List(Of String) = Nothing
-        Ui.Drive(Sub(Driver)
-                     Driver.OnWindow(Of FrmLoadDefaultPara)(Sub(f)
-                                                               f.fbdUploadTest.SelectedPath = Folder
-                                                               f.BtnTestUpload.PerformClick()
-                                                           End Sub)
-                     Driver.OnWindow(Function(w) w.Text = "Browse For Folder", Sub(w) Ui.Click(w, "OK"))
-                     Driver.OnWindow(Of FrmInitializeTestParameters)(Sub(w)
-                                                                        w.OptAllTests.Checked = True
-                                                                        w.CmdClear.PerformClick()
-                                                                        Assert.Equal(0, w.ChkListTests.CheckedItems.Count)
-                                                                        w.CmdOk.PerformClick()
-                                                                        w.ChkListTests.SetItemChecked(0, True)
-                                                                        w.CmdOk.PerformClick()
-                                                                    End Sub)
-                     Driver.OnMessage("Are you sure", "Yes")
-                     Driver.OnWindow(Of FrmUserConfirmation)(Sub(w) w.BtnNo.PerformClick())
-                     Driver.OnWindow(Function(w) TypeOf w Is FrmLoadDefaultPara AndAlso CType(w, FrmLoadDefaultPara).BtnTestUpload.Visible,
-                                     Sub(w)
-                                         Lines = Ui.Panel(CType(w, FrmLoadDefaultPara))
-                                         CType(w, FrmLoadDefaultPara).BtnExit.PerformClick()
-                                     End Sub)
-                 End Sub)
+        Dim Lines As List(Of String) = Ui.Drive(Sub(Driver)
+                                                    Driver.ChooseTestFolder(Folder)
+                                                    Driver.OnWindow(Of FrmInitializeTestParameters)(Sub(w)
+                                                                                                       w.OptAllTests.Checked = True
+                                                                                                       w.CmdClear.PerformClick()
+                                                                                                       Assert.Equal(0, w.ChkListTests.CheckedItems.Count)
+                                                                                                       w.CmdOk.PerformClick()
+                                                                                                       w.ChkListTests.SetItemChecked(0, True)
+                                                                                                       w.CmdOk.PerformClick()
+                                                                                                   End Sub)
+                                                    Driver.OnMessage("Are you sure", "Yes")
+                                                    Driver.OnWindow(Of FrmUserConfirmation)(Sub(w) w.BtnNo.PerformClick())
+                                                    Driver.ExitWhen(Function(f) f.BtnTestUpload.Visible)
+                                                End Sub).FinalPanel
         Assert.Equal({"No Test(s) selected"}, Lines)
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM TblTest WHERE TestName = 'CANA'"))
     End Sub

@@ -1,29 +1,19 @@
 Public Class UploadTestTests
     ''' <summary>Folder dialog, selection dialog (All, OK), "Are you sure" and the confirmation dialog, then the panel.</summary>
     Friend Shared Function UploadFolder(ByVal Folder As String, ByVal Confirm As Action(Of FrmUserConfirmation), ParamArray Questions As String()) As List(Of String)
-        Dim Lines As List(Of String) = Nothing
-        Ui.Drive(Sub(Driver)
-            Driver.OnWindow(Of FrmLoadDefaultPara)(Sub(f)
-                                                      f.fbdUploadTest.SelectedPath = Folder
-                                                      f.BtnTestUpload.PerformClick()
-                                                  End Sub)
-            Driver.OnWindow(Function(w) w.Text = "Browse For Folder", Sub(w) Ui.Click(w, "OK"))
-            Driver.OnWindow(Of FrmInitializeTestParameters)(Sub(w)
-                                                               w.OptAllTests.Checked = True
-                                                               w.CmdOk.PerformClick()
-                                                           End Sub)
-            Driver.OnMessage("Are you sure", "Yes")
-            Driver.OnWindow(Of FrmUserConfirmation)(Confirm)
-            For Each Question As String In Questions
-                Driver.OnMessage(Question, "Yes")
-            Next
-            Driver.OnWindow(Function(w) TypeOf w Is FrmLoadDefaultPara AndAlso Ui.Panel(CType(w, FrmLoadDefaultPara)).Contains("Test Parameters Upload Completed."),
-                            Sub(w)
-                                Lines = Ui.Panel(CType(w, FrmLoadDefaultPara))
-                                CType(w, FrmLoadDefaultPara).BtnExit.PerformClick()
-                            End Sub)
-                 End Sub)
-        Return Lines
+        Return Ui.Drive(Sub(Driver)
+                            Driver.ChooseTestFolder(Folder)
+                            Driver.OnWindow(Of FrmInitializeTestParameters)(Sub(w)
+                                                                               w.OptAllTests.Checked = True
+                                                                               w.CmdOk.PerformClick()
+                                                                           End Sub)
+                            Driver.OnMessage("Are you sure", "Yes")
+                            Driver.OnWindow(Of FrmUserConfirmation)(Confirm)
+                            For Each Question As String In Questions
+                                Driver.OnMessage(Question, "Yes")
+                            Next
+                            Driver.ExitWhen(Function(f) Ui.Panel(f).Contains("Test Parameters Upload Completed."))
+                        End Sub).FinalPanel
     End Function
 
     <Fact>
