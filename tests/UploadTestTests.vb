@@ -30,6 +30,7 @@ Public Class UploadTestTests
         Assert.Equal("200", Scalar("SELECT Reagent1Volume FROM TblTestVolumes WHERE TestCode = " & Code))
         Assert.Equal("1", Scalar("SELECT COUNT(*) FROM TblTestVolumesInit WHERE TestCode = " & Code))
         Assert.Equal("3", Scalar("SELECT COUNT(*) FROM TblTestReferenceRanges WHERE TestCode = " & Code))
+        Assert.Empty(Directory.GetFiles(strLogDirectory, "ConsumableManagementBlockDVD_USB_Log_*"))
         Assert.Equal("2", Scalar("SELECT COUNT(*) FROM TblTestRgtUsedMst A INNER JOIN TblConsumableRgtTypeMst B ON A.RID = B.RID INNER JOIN TblConsumable C ON B.ConsumableCode = C.ConsumableCode WHERE C.ReagentCode = 11 AND B.ISValid = 1 AND A.TestCode = " & Code))
     End Sub
 
