@@ -1,3 +1,4 @@
+' Part of the SQL Server stand-in: T-SQL run on SQLite.
 Imports System.IO
 Imports System.Text
 Imports Microsoft.Data.Sqlite

@@ -1,3 +1,4 @@
+' Part of the SQL Server stand-in: the TDS protocol side.
 Imports System.IO
 Imports System.Net.Sockets
 Imports System.Text
