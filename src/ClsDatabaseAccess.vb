@@ -20,6 +20,10 @@ Public Class ClsDatabaseAccess
     ''' Shared by all instances and compared with 3 before a new instance is built.
     ''' </summary>
     Private Shared IntPriInstanceCount As Short = 0
+    ''' <summary>
+    ''' True once this instance took one of the counted places, which Dispose gives back.
+    ''' </summary>
+    Private BlnPriCounted As Boolean
 #Region "Setting Timeout Properties"
     ''' <summary>
     ''' Affects only later commands of this instance. The value is in seconds.
@@ -113,6 +117,7 @@ Public Class ClsDatabaseAccess
             ' Reached only after one of the two Open calls succeeds, so a failed construction does
             ' not take one of the three slots.
             IntPriInstanceCount += 1
+            BlnPriCounted = True
         Catch ex As Exception
             Dim StrLocLogConString As String = StrLocConString
             ' Every occurrence of the password text in the string is replaced with ***** before
@@ -289,14 +294,12 @@ Public Class ClsDatabaseAccess
             ErrorLog(ex, "FunPubExecuteStoredProc  " & vbCrLf & StrLocStoredProcName, False)
             Return False
         Finally
+            ' Clearing detaches the caller's parameters, so the same array can be passed again.
+            If Not IsNothing(ObjLocCmdStoredProc) Then ObjLocCmdStoredProc.Parameters.Clear()
             ObjLocCmdStoredProc = Nothing
         End Try
     End Function
 
-    ''' <summary>
-    ''' Sets no transaction on the command, so call it only when no transaction is open on this
-    ''' instance.
-    ''' </summary>
     Public Function FunPubExecuteStoredProc(ByRef ObjLocDataSet As DataSet, ByVal StrLocStpName As String, Optional ByVal StrLocTableName As String = "", Optional ByVal ArrSqlPara As SqlParameter() = Nothing) As Boolean Implements IDatabaseAccess.FunPubExecuteStoredProc
         Dim ObjLocCmd As SqlCommand
         Dim ObjLocDA As SqlDataAdapter
@@ -305,6 +308,7 @@ Public Class ClsDatabaseAccess
             With ObjLocCmd
                 .CommandType = CommandType.StoredProcedure
                 .Connection = ObjPriSqlConnection
+                .Transaction = ObjPriSqlTransaction
                 .CommandText = StrLocStpName
                 .CommandTimeout = PriIntDbCommandTimeOut
                 If Not IsNothing(ArrSqlPara) Then
@@ -325,6 +329,7 @@ Public Class ClsDatabaseAccess
             ErrorLog(ex, "FunPubExecuteStoredProc" & vbCrLf & StrLocStpName, False)
             Return False
         Finally
+            If Not IsNothing(ObjLocCmd) Then ObjLocCmd.Parameters.Clear()
             ObjLocCmd = Nothing
             ObjLocDA = Nothing
         End Try
@@ -406,6 +411,7 @@ Public Class ClsDatabaseAccess
             ' table has a primary key, rows with matching keys are updated instead.
             If BlnLocClearDataTable Then ObjLocDataTable.Rows.Clear()
             ObjLocCmd = New SqlCommand(StrLocSQLQuery, ObjPriSqlConnection)
+            ObjLocCmd.Transaction = ObjPriSqlTransaction
             ObjLocCmd.CommandTimeout = PriIntDbCommandTimeOut
             ObjLocSqlDA = New SqlDataAdapter(ObjLocCmd)
             ObjLocSqlDA.Fill(ObjLocDataTable)
@@ -465,18 +471,23 @@ Public Class ClsDatabaseAccess
         End Try
     End Function
 
-    Public Function FunPubInsertUpdateDelete(ByVal StrLocSQLQuery As String) As Boolean Implements IDatabaseAccess.FunPubInsertUpdateDelete
+    ''' <summary>
+    ''' Values given in ArrLocSqlParameters are sent apart from the text, as its @ parameters.
+    ''' </summary>
+    Public Function FunPubInsertUpdateDelete(ByVal StrLocSQLQuery As String, Optional ByVal ArrLocSqlParameters() As SqlParameter = Nothing) As Boolean Implements IDatabaseAccess.FunPubInsertUpdateDelete
         Dim ObjLocSqlCmd As SqlCommand
         Try
             ObjLocSqlCmd = New SqlCommand(StrLocSQLQuery, ObjPriSqlConnection)
             ObjLocSqlCmd.Transaction = Me.ObjPriSqlTransaction
             ObjLocSqlCmd.CommandTimeout = PriIntDbCommandTimeOut
+            If Not IsNothing(ArrLocSqlParameters) Then ObjLocSqlCmd.Parameters.AddRange(ArrLocSqlParameters)
             ObjLocSqlCmd.ExecuteNonQuery()
             Return True
         Catch ex As Exception
             ErrorLog(ex, "FunPubInsertUpdateDelete   " & vbCrLf & StrLocSQLQuery, False)
             Return False
         Finally
+            If Not IsNothing(ObjLocSqlCmd) Then ObjLocSqlCmd.Parameters.Clear()
             ObjLocSqlCmd = Nothing
         End Try
     End Function
@@ -530,6 +541,7 @@ Public Class ClsDatabaseAccess
                 End If
                 ObjPriSqlConnection = Nothing
             End If
+            If BlnPriCounted Then IntPriInstanceCount -= 1
 
         End If
         Me.disposedValue = True

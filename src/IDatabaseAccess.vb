@@ -15,7 +15,7 @@ Public Interface IDatabaseAccess
     Function FunPubGetDataTable(ByRef ObjLocDataTable As DataTable, ByVal StrLocSQLQuery As String, Optional ByVal BlnLocClearDataTable As Boolean = True) As Boolean
     Function FunPubGetSingleField(ByVal StrLocSQLQuery As String) As String
     Function FunPubGetSingleFieldWithTrans(ByVal StrLocSQLQuery As String) As String
-    Function FunPubInsertUpdateDelete(ByVal StrLocSQLQuery As String) As Boolean
+    Function FunPubInsertUpdateDelete(ByVal StrLocSQLQuery As String, Optional ByVal ArrLocSqlParameters() As SqlParameter = Nothing) As Boolean
     Sub BeginTransaction()
     Sub CommitTransaction()
     Sub RollbackTransaction()

@@ -26,6 +26,34 @@ Public Class ProgramRuleTests
                           End Sub)
     End Sub
 
+    <Fact>
+    Public Sub DatabaseAccess_DisposedInstancesFreeTheirPlace_ParametersAndTransactionsCanBeUsedAgain()
+        Dim Created As New List(Of Boolean)
+        Dim Results As New List(Of Boolean)
+        Ui.Drive(Sub(Driver)
+                     Driver.OnWindow(Of FrmLoadDefaultPara)(Sub(f)
+                                                               For Attempt As Integer = 1 To 3
+                                                                   Using Other As ClsDatabaseAccess = ClsDatabaseAccess.FunPubCreateDatabaseClass()
+                                                                       Created.Add(Other IsNot Nothing)
+                                                                   End Using
+                                                               Next
+                                                               Dim Check As SqlClient.SqlParameter() = {New SqlClient.SqlParameter("@TestCode", 0), New SqlClient.SqlParameter("@CurveCodeNew", 1),
+                                                                   New SqlClient.SqlParameter("@RetCode", 0) With {.Direction = ParameterDirection.Output}}
+                                                               For Each Call_ As Integer In {1, 2}
+                                                                   Results.Add(ClsDB_OFFLINE.FunPubExecuteStoredProc("StpCheckCalibCurveData", Check))
+                                                                   Results.Add(ClsDB_OFFLINE.FunPubExecuteStoredProc(New DataSet(), "StpCheckCalibCurveData", "", Check))
+                                                               Next
+                                                               ClsDB_OFFLINE.BeginTransaction()
+                                                               Results.Add(ClsDB_OFFLINE.FunPubGetDataTable(New DataTable(), "SELECT COUNT(*) FROM TblTest"))
+                                                               ClsDB_OFFLINE.RollbackTransaction()
+                                                               f.BtnExit.PerformClick()
+                                                           End Sub)
+                     Driver.OnMessage("More Instances Are Not Allowed", "OK")
+                 End Sub)
+        Assert.Equal({True, True, True}, Created)
+        Assert.Equal({True, True, True, True, True}, Results)
+    End Sub
+
     <Theory>
     <InlineData("Glu 12", True)>
     <InlineData("ALT-2", False)>

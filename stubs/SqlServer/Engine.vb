@@ -368,6 +368,16 @@ Partial Public Class Session
             WriteResultSet(New String() {"spid", "ecid", "status", "loginame", "hostname", "blk", "dbname", "cmd", "request_id"}, {TdsType.Int2, TdsType.Int2, TdsType.NVarChar, TdsType.NVarChar, TdsType.NVarChar, TdsType.NVarChar, TdsType.NVarChar, TdsType.NVarChar, TdsType.Int4}, LstRows, CByte(&HFF))
             Return 0
         End If
+        ' sp_executesql (procedure id 10 on the wire): the statement, its parameters' declarations, then their values.
+        If StrName = "#10" OrElse StrName.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then
+            Dim ObjStatementFrame As New Frame With {.InProcedure = True}
+            If LstArgs.Count > 1 Then RunScript("DECLARE " & CStr(LstArgs(1).Value), ObjStatementFrame)
+            For Each ObjArg As ProcArgument In LstArgs.Skip(2)
+                SetVariable(ObjStatementFrame, ObjArg.Name, ObjArg.Value)
+            Next
+            RunScript(CStr(LstArgs(0).Value), ObjStatementFrame)
+            Return 0
+        End If
         Dim ObjProc As CreateProcedureStatement = Store.GetProcedure(StrName)
         If ObjProc Is Nothing Then Throw New SqlError(2812, "Could not find stored procedure '" & StrName & "'.")
         Dim ObjFrame As New Frame With {.InProcedure = True}
