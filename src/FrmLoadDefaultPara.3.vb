@@ -221,8 +221,8 @@ Partial Public Class FrmLoadDefaultPara
                                 ''Checking For Proper Test Setting
                             ElseIf (BytLocTestRgtCnt = 3) Then
                                 If (Val(strLocDataValue) = 0 Or _
-                                      (Val(strLocDataValue) < ObjPubStructSysParameter.IntPubR2MinValue Or _
-                                      (Val(strLocDataValue) > ObjPubStructSysParameter.IntPubR2MaxValue Or strLocDataValue <> Format(Val(strLocDataValue), "0")))) Then
+                                      (Val(strLocDataValue) < ObjPubStructSysParameter.IntPubR3MinValue Or _
+                                      (Val(strLocDataValue) > ObjPubStructSysParameter.IntPubR3MaxValue Or strLocDataValue <> Format(Val(strLocDataValue), "0")))) Then
                                     FunPriDisplayMessage(strValidityMsgTop & strLocColName, ERROR_MESSAGE)
                                     BlnLocFlgReturn = ProperData
                                     Exit Function

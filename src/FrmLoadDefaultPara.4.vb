@@ -13,8 +13,8 @@ Partial Public Class FrmLoadDefaultPara
 	' RETURNS       :   True if the reference ranges are valid
 	'-------------------------------------------------------------------------------
 	Private Function FunPriFrmValidateXMLRefRanges(ByRef dtXMLData As DataSet) As Boolean
-        Dim intRowCnt As Byte
-        Dim intColCnt As Byte
+        Dim intRowCnt As Integer
+        Dim intColCnt As Integer
         Dim strVal As String
         Dim strColName As String
         Try
@@ -23,8 +23,8 @@ Partial Public Class FrmLoadDefaultPara
             intColCnt = 0
             FunPriFrmValidateXMLRefRanges = False
 
-            ' Any exception, such as a missing "TR" table, fewer than three tables or more than
-            ' 256 rows overflowing the Byte counters, is logged in the Catch and returns False.
+            ' Any exception, such as a missing "TR" table or fewer than three tables, is logged in
+            ' the Catch and returns False.
             If dtXMLData.Tables(2).Rows.Count > 0 Then
                 For intRowCnt = 0 To dtXMLData.Tables("TR").Rows.Count - 1
                     For intColCnt = 0 To dtXMLData.Tables("TR").Columns.Count - 1

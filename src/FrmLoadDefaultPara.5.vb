@@ -361,12 +361,11 @@ Partial Public Class FrmLoadDefaultPara
 
                     Case "OnlineCalib"
                         'When the curve code is 3 (constant), the online calib = false
+                        dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("OnlineCalib") = 0
                         If dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("CurveCode") = CStr(3) Then
                             dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("OnlineCalib") = 0
 
-                        End If
-                        dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("OnlineCalib") = 0
-                        If UCase(strLocXMLFieldValue) = "TRUE" Then
+                        ElseIf UCase(strLocXMLFieldValue) = "TRUE" Then
                             dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("OnlineCalib") = 1
                         End If
 

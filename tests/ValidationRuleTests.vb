@@ -1,12 +1,14 @@
 ''' <summary>FunPriFrmValidateXML, FunPriFrmValidateXMLVol and FunPriFrmValidateXMLRefRanges on a valid test with one value changed.</summary>
 Public Class ValidationRuleTests
-    Private Shared Function Validate(ByVal Method As String, ByVal Table As String, ByVal Column As String, ByVal Value As String, Optional ByVal Check As Action(Of DataSet) = Nothing) As String
+    Private Shared Function Validate(ByVal Method As String, ByVal Table As String, ByVal Column As String, ByVal Value As String, Optional ByVal Check As Action(Of DataSet) = Nothing,
+                                     Optional ByVal Reagents As Byte = 2, Optional ByVal Prepare As Action(Of DataSet) = Nothing) As String
         Dim Parameters As DataSet = NewTest("RULA", 31)
         Parameters.Tables(Table).Rows(0)(Column) = Value
+        If Prepare IsNot Nothing Then Prepare(Parameters)
         Dim Message As String = ""
         Ui.WithMainWindow(Sub(f)
                               GetType(FrmLoadDefaultPara).GetField("strCurrUpldTest", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(f, "RULA")
-                              Dim Valid As Boolean = If(Method = "FunPriFrmValidateXMLRefRanges", CBool(Ui.CallPrivate(f, Method, Parameters)), CBool(Ui.CallPrivate(f, Method, Parameters, CByte(2))))
+                              Dim Valid As Boolean = If(Method = "FunPriFrmValidateXMLRefRanges", CBool(Ui.CallPrivate(f, Method, Parameters)), CBool(Ui.CallPrivate(f, Method, Parameters, Reagents)))
                               Message = If(Valid, "", Ui.Panel(f).Single())
                               If Check IsNot Nothing Then Check(Parameters)
                           End Sub)
@@ -43,6 +45,8 @@ Public Class ValidationRuleTests
         Next
         Assert.Equal("", Validate("FunPriFrmValidateXML", "T", "TechnicalMax", "5", Sub(d) Row = d.Tables("T").Rows(0)))
         Assert.Equal({"0", "0"}, {Row("TechnicalMin").ToString(), Row("TechnicalMax").ToString()})
+        Assert.Equal("", Validate("FunPriFrmValidateXML", "T", "OnlineCalib", "TRUE", Sub(d) Row = d.Tables("T").Rows(0), Prepare:=Sub(d) d.Tables("T").Rows(0)("CurveCode") = "3"))
+        Assert.Equal("0", Row("OnlineCalib").ToString())
     End Sub
 
     <Theory>
@@ -53,8 +57,9 @@ Public Class ValidationRuleTests
     <InlineData("Reagent1Volume", "400", "Reagent1Volume")>
     <InlineData("Reagent1Volume", "20", "Total Reaction Volume")>
     <InlineData("DiluentRatioNormal", "200", "DiluentRatioNormal")>
-    Public Sub ValidateXMLVol_RejectsTheVolume(ByVal Column As String, ByVal Value As String, ByVal Field As String)
-        Assert.Equal("RULA : Upload Test is Terminated.Invalid Data - " & Field, Validate("FunPriFrmValidateXMLVol", "TV", Column, Value))
+    <InlineData("Reagent3Volume", "160", "Reagent3Volume", 3)>
+    Public Sub ValidateXMLVol_RejectsTheVolume(ByVal Column As String, ByVal Value As String, ByVal Field As String, Optional ByVal Reagents As Byte = 2)
+        Assert.Equal("RULA : Upload Test is Terminated.Invalid Data - " & Field, Validate("FunPriFrmValidateXMLVol", "TV", Column, Value, Reagents:=Reagents))
     End Sub
 
     <Fact>
@@ -72,5 +77,14 @@ Public Class ValidationRuleTests
     <InlineData("Gender", "9", "")>
     Public Sub ValidateXMLRefRanges_ChecksSampleTypeAndGender(ByVal Column As String, ByVal Value As String, ByVal Message As String)
         Assert.Equal(Message, Validate("FunPriFrmValidateXMLRefRanges", "TR", Column, Value))
+    End Sub
+
+    <Fact>
+    Public Sub ValidateXMLRefRanges_AcceptsMoreThan255Rows()
+        Assert.Equal("", Validate("FunPriFrmValidateXMLRefRanges", "TR", "Gender", "0", Prepare:=Sub(d)
+                                                                                                     For Copy As Integer = 1 To 300
+                                                                                                         d.Tables("TR").ImportRow(d.Tables("TR").Rows(0))
+                                                                                                     Next
+                                                                                                 End Sub))
     End Sub
 End Class

@@ -234,7 +234,7 @@ INSERT INTO TblSystemParameter (HostMode, ISE, LaboratoryName, DefaultLanguage) 
 INSERT INTO TblInstruments (InstrumentId, InstrumentName, InstrumentValid, ReagentTypes, R2DispensingCycle, ProbeAspirationVolume,
     R1MinValue, R1MaxValue, R2MinValue, R2MaxValue, R3MinValue, R3MaxValue, ReactionVolMin, ReactionVolMax,
     SampleVolMin, SampleVolMax, SampleVolMaxDil, ISE)
-    VALUES (1, N'Analyser 1', 1, 2, 10, 0.5, 20, 350, 10, 200, 10, 200, 180, 550, 2, 35, 20, 0)
+    VALUES (1, N'Analyser 1', 1, 2, 10, 0.5, 20, 350, 10, 200, 10, 150, 180, 550, 2, 35, 20, 0)
 INSERT INTO TblUnits (UnitName, UnitValid) VALUES (N'mg/dL', 1)
 INSERT INTO TblUnits (UnitName, UnitValid) VALUES (N'mmol/L', 1)
 INSERT INTO TblUnits (UnitName, UnitValid) VALUES (N'U/L', 1)
