@@ -91,6 +91,7 @@ Partial Public Class FrmLoadDefaultPara
             If StrDBStatus <> "" Then
                 MessageBox.Show(StrDBStatus)
                 Application.Exit()
+                Exit Sub
             End If
 
             Call FunPubOpenFileToWrite(StrLocTestParaLogFileName, "@@@ " & StrPubApplicationName & " Application Started. @@@")
@@ -473,6 +474,7 @@ loopNext:
                     End Try
                 End While
                 FunPriDisplayMessage("Consumable(s) Upload Completed.", SEVERITY.Info)
+                ProcessNewConsXMLWithUnit = True
             Else
                 FunPriDisplayMessage("XML File Format is Invalid.", SEVERITY.Info)
             End If
