@@ -108,8 +108,8 @@ Partial Public Class FrmLoadDefaultPara
                 For RowIndex = 0 To DSLocXMLData.Tables("T").Rows.Count - 1
                     BlnLocTest = False
                     BlnLocRgt = False
-                    StrLocTestdts = DSLocXMLData.Tables("T").Rows(0).Item("TestName")
-                    IntLocReagentCode = Val(DSLocXMLData.Tables("T").Rows(0).Item("ReagentCode"))
+                    StrLocTestdts = DSLocXMLData.Tables("T").Rows(RowIndex).Item("TestName")
+                    IntLocReagentCode = Val(DSLocXMLData.Tables("T").Rows(RowIndex).Item("ReagentCode"))
 
                     DsLocTestData = Nothing
                     DsLocTestData = New DataSet
@@ -151,7 +151,7 @@ Partial Public Class FrmLoadDefaultPara
                             Select Case StrLocTestParaCheck
                                 Case "TestCode"
 
-                                    IntLocTestCode = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("TestCode").ToString.Trim)
+                                    IntLocTestCode = Val(DsLocTestData.Tables(0).Rows(0).Item("TestCode").ToString.Trim)
 
                                 Case "TestName"
 
@@ -161,12 +161,12 @@ Partial Public Class FrmLoadDefaultPara
                                         StrLocTstRptName = DSLocXMLData.Tables("T").Rows(RowIndex).Item("TestReportName").ToString.Trim
                                         BlnLocOverwrite = True
                                     Else
-                                        StrLocTstRptName = DsLocTestData.Tables(0).Rows(RowIndex).Item("TestReportName").ToString.Trim
+                                        StrLocTstRptName = DsLocTestData.Tables(0).Rows(0).Item("TestReportName").ToString.Trim
                                     End If
 
                                 Case "TestHostName"
 
-                                    StrLocTstHstName = DsLocTestData.Tables(0).Rows(RowIndex).Item("TestHostName").ToString.Trim
+                                    StrLocTstHstName = DsLocTestData.Tables(0).Rows(0).Item("TestHostName").ToString.Trim
 
                                 Case "UnitCode"
 
@@ -176,12 +176,12 @@ Partial Public Class FrmLoadDefaultPara
 
                                 Case "ReagentsUsed"
 
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("ReagentsUsed").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("ReagentsUsed").ToString.Trim) Then
                                         IntLocReagentsUsed = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("ReagentsUsed").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("ReagentsUsed").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocReagentsUsed = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("ReagentsUsed").ToString.Trim)
+                                        IntLocReagentsUsed = Val(DsLocTestData.Tables(0).Rows(0).Item("ReagentsUsed").ToString.Trim)
                                     End If
 
 
@@ -189,146 +189,146 @@ Partial Public Class FrmLoadDefaultPara
                                     DSLocXMLData.Tables(0).Rows(RowIndex).Item("SampleVolumeType") = "N"
 
                                 Case "CurveCode"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("CurveCode").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("CurveCode").ToString.Trim) Then
                                         IntLocCurveCode = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("CurveCode").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("CurveCode").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocCurveCode = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("CurveCode").ToString.Trim)
+                                        IntLocCurveCode = Val(DsLocTestData.Tables(0).Rows(0).Item("CurveCode").ToString.Trim)
                                     End If
 
                                 Case "TestReplicates"
 
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("TestReplicates").ToString.Trim) AndAlso IntPubOverwriteWeakParam = 1 Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("TestReplicates").ToString.Trim) AndAlso IntPubOverwriteWeakParam = 1 Then
                                         IntLocTestReplicates = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("TestReplicates").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("TestReplicates").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocTestReplicates = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("TestReplicates").ToString.Trim)
+                                        IntLocTestReplicates = Val(DsLocTestData.Tables(0).Rows(0).Item("TestReplicates").ToString.Trim)
                                     End If
 
                                 Case "StdReplicates"
 
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("StdReplicates").ToString.Trim) AndAlso IntPubOverwriteWeakParam = 1 Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("StdReplicates").ToString.Trim) AndAlso IntPubOverwriteWeakParam = 1 Then
                                         IntLocStdReplicates = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("StdReplicates").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("StdReplicates").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocStdReplicates = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("StdReplicates").ToString.Trim)
+                                        IntLocStdReplicates = Val(DsLocTestData.Tables(0).Rows(0).Item("StdReplicates").ToString.Trim)
                                     End If
 
                                 Case "ControlReplicates"
 
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("ControlReplicates").ToString.Trim) AndAlso IntPubOverwriteWeakParam = 1 Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("ControlReplicates").ToString.Trim) AndAlso IntPubOverwriteWeakParam = 1 Then
                                         IntLocCntrlReplicates = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("ControlReplicates").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("ControlReplicates").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocCntrlReplicates = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("ControlReplicates").ToString.Trim)
+                                        IntLocCntrlReplicates = Val(DsLocTestData.Tables(0).Rows(0).Item("ControlReplicates").ToString.Trim)
                                     End If
 
                                 Case "M1Start"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("M1Start").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("M1Start").ToString.Trim) Then
                                         IntLocM1Start = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("M1Start").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("M1Start").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocM1Start = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("M1Start").ToString.Trim)
+                                        IntLocM1Start = Val(DsLocTestData.Tables(0).Rows(0).Item("M1Start").ToString.Trim)
                                     End If
 
                                 Case "M1End"
 
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("M1End").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("M1End").ToString.Trim) Then
                                         IntLocM1End = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("M1End").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("M1End").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocM1End = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("M1End").ToString.Trim)
+                                        IntLocM1End = Val(DsLocTestData.Tables(0).Rows(0).Item("M1End").ToString.Trim)
                                     End If
 
                                 Case "M2Start"
 
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("M2Start").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("M2Start").ToString.Trim) Then
                                         IntLocM2Start = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("M2Start").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("M2Start").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocM2Start = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("M2Start").ToString.Trim)
+                                        IntLocM2Start = Val(DsLocTestData.Tables(0).Rows(0).Item("M2Start").ToString.Trim)
                                     End If
 
                                 Case "M2End"
 
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("M2End").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("M2End").ToString.Trim) Then
                                         IntLocM2End = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("M2End").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("M2End").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocM2End = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("M2End").ToString.Trim)
+                                        IntLocM2End = Val(DsLocTestData.Tables(0).Rows(0).Item("M2End").ToString.Trim)
                                     End If
 
                                 Case "FlexM2Start"
 
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("FlexM2Start").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("FlexM2Start").ToString.Trim) Then
                                         IntLocFlexM2Start = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("FlexM2Start").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("FlexM2Start").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocFlexM2Start = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("FlexM2Start").ToString.Trim)
+                                        IntLocFlexM2Start = Val(DsLocTestData.Tables(0).Rows(0).Item("FlexM2Start").ToString.Trim)
                                     End If
                                 Case "FlexM2End"
 
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("FlexM2End").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("FlexM2End").ToString.Trim) Then
                                         IntLocFlexM2End = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("FlexM2End").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("FlexM2End").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocFlexM2End = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("FlexM2End").ToString.Trim)
+                                        IntLocFlexM2End = Val(DsLocTestData.Tables(0).Rows(0).Item("FlexM2End").ToString.Trim)
                                     End If
 
                                 Case "Wavelength1"
 
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("Wavelength1").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("Wavelength1").ToString.Trim) Then
                                         IntLocWavelength1 = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("Wavelength1").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("Wavelength1").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocWavelength1 = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("Wavelength1").ToString.Trim)
+                                        IntLocWavelength1 = Val(DsLocTestData.Tables(0).Rows(0).Item("Wavelength1").ToString.Trim)
                                     End If
 
                                 Case "Wavelength2"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("Wavelength2").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("Wavelength2").ToString.Trim) Then
                                         IntLocWavelength2 = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("Wavelength2").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("Wavelength2").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocWavelength2 = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("Wavelength2").ToString.Trim)
+                                        IntLocWavelength2 = Val(DsLocTestData.Tables(0).Rows(0).Item("Wavelength2").ToString.Trim)
                                     End If
 
                                 Case "MethodCode"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("MethodCode").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("MethodCode").ToString.Trim) Then
                                         IntLocMethodCode = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("MethodCode").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("MethodCode").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocMethodCode = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("MethodCode").ToString.Trim)
+                                        IntLocMethodCode = Val(DsLocTestData.Tables(0).Rows(0).Item("MethodCode").ToString.Trim)
                                     End If
 
                                 Case "ProzoneValue"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("ProzoneValue").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("ProzoneValue").ToString.Trim) Then
                                         IntLocProzoneValue = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("ProzoneValue").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("ProzoneValue").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocProzoneValue = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("ProzoneValue").ToString.Trim)
+                                        IntLocProzoneValue = Val(DsLocTestData.Tables(0).Rows(0).Item("ProzoneValue").ToString.Trim)
                                     End If
 
                                 Case "ProzoneDirection"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("ProzoneDirection").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("ProzoneDirection").ToString.Trim) Then
                                         IntLocProzoneDirection = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("ProzoneDirection").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("ProzoneDirection").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocProzoneDirection = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("ProzoneDirection").ToString.Trim)
+                                        IntLocProzoneDirection = Val(DsLocTestData.Tables(0).Rows(0).Item("ProzoneDirection").ToString.Trim)
                                     End If
 
 
@@ -341,60 +341,60 @@ Partial Public Class FrmLoadDefaultPara
                                     If IntPubOverwriteWeakParam = 1 Then
                                         IntLocControInterval = Val(DSLocXMLData.Tables("T").Rows(RowIndex).Item("ControlInterval").ToString.Trim)
                                     Else
-                                        IntLocControInterval = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("ControlInterval").ToString.Trim)
+                                        IntLocControInterval = Val(DsLocTestData.Tables(0).Rows(0).Item("ControlInterval").ToString.Trim)
                                     End If
 
                                 Case "DecimalPlaces"
-                                    If Val(StrLocInsertValues) = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("DecimalPlaces").ToString.Trim) = False And IntPubOverwriteWeakParam = 1 Then
+                                    If Val(StrLocInsertValues) = Val(DsLocTestData.Tables(0).Rows(0).Item("DecimalPlaces").ToString.Trim) = False And IntPubOverwriteWeakParam = 1 Then
                                         IntLocDecimalPlaces = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("DecimalPlaces").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("DecimalPlaces").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocDecimalPlaces = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("DecimalPlaces").ToString.Trim)
+                                        IntLocDecimalPlaces = Val(DsLocTestData.Tables(0).Rows(0).Item("DecimalPlaces").ToString.Trim)
                                     End If
 
                                 Case "TechnicalMin"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("TechnicalMin").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("TechnicalMin").ToString.Trim) Then
                                         DblLocTechMin = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("TechnicalMin").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("TechnicalMin").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        DblLocTechMin = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("TechnicalMin").ToString.Trim)
+                                        DblLocTechMin = Val(DsLocTestData.Tables(0).Rows(0).Item("TechnicalMin").ToString.Trim)
                                     End If
 
                                 Case "TechnicalMax"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("TechnicalMax").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("TechnicalMax").ToString.Trim) Then
                                         DblLocTechMax = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("TechnicalMax").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("TechnicalMax").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        DblLocTechMax = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("TechnicalMax").ToString.Trim)
+                                        DblLocTechMax = Val(DsLocTestData.Tables(0).Rows(0).Item("TechnicalMax").ToString.Trim)
                                     End If
 
                                 Case "LinearityLimit"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("LinearityLimit").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("LinearityLimit").ToString.Trim) Then
                                         IntLocLinearityLimit = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("LinearityLimit").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("LinearityLimit").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocLinearityLimit = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("LinearityLimit").ToString.Trim)
+                                        IntLocLinearityLimit = Val(DsLocTestData.Tables(0).Rows(0).Item("LinearityLimit").ToString.Trim)
                                     End If
 
                                 Case "CoefficientA"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("CoefficientA").ToString.Trim) And IntPubOverwriteWeakParam = 1 Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("CoefficientA").ToString.Trim) And IntPubOverwriteWeakParam = 1 Then
                                         DblLocCoeffA = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("CoefficientA").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("CoefficientA").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        DblLocCoeffA = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("CoefficientA").ToString.Trim)
+                                        DblLocCoeffA = Val(DsLocTestData.Tables(0).Rows(0).Item("CoefficientA").ToString.Trim)
                                     End If
                                 Case "CoefficientB"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("CoefficientB").ToString.Trim) And IntPubOverwriteWeakParam = 1 Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("CoefficientB").ToString.Trim) And IntPubOverwriteWeakParam = 1 Then
                                         DblLocCoeffB = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("CoefficientB").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("CoefficientB").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        DblLocCoeffB = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("CoefficientB").ToString.Trim)
+                                        DblLocCoeffB = Val(DsLocTestData.Tables(0).Rows(0).Item("CoefficientB").ToString.Trim)
                                     End If
 
                                 Case "DisplaySequence"
@@ -418,21 +418,21 @@ Partial Public Class FrmLoadDefaultPara
                                     DSLocXMLData.Tables("T").Rows(RowIndex).Item("TestValid") = 1
 
                                 Case "ReactionAbsDirection"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("ReactionAbsDirection").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("ReactionAbsDirection").ToString.Trim) Then
                                         IntLocReactionAbsDirection = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("ReactionAbsDirection").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("ReactionAbsDirection").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        IntLocReactionAbsDirection = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("ReactionAbsDirection").ToString.Trim)
+                                        IntLocReactionAbsDirection = Val(DsLocTestData.Tables(0).Rows(0).Item("ReactionAbsDirection").ToString.Trim)
                                     End If
                                 Case "ReactionAbsLimit"
 
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("ReactionAbsLimit").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("ReactionAbsLimit").ToString.Trim) Then
                                         DecLocReactionAbsLimit = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("ReactionAbsLimit").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("ReactionAbsLimit").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        DecLocReactionAbsLimit = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("ReactionAbsLimit").ToString.Trim)
+                                        DecLocReactionAbsLimit = Val(DsLocTestData.Tables(0).Rows(0).Item("ReactionAbsLimit").ToString.Trim)
                                     End If
 
                                 Case "AcceptableLimit"
@@ -459,21 +459,21 @@ Partial Public Class FrmLoadDefaultPara
                                     DSLocXMLData.Tables("T").Rows(RowIndex).Item("ControlIntCount") = 0
 
                                 Case "RgtAbsMin"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("RgtAbsMin").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("RgtAbsMin").ToString.Trim) Then
                                         DecLocRgtAbsMin = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("RgtAbsMin").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("RgtAbsMin").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        DecLocRgtAbsMin = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("RgtAbsMin").ToString.Trim)
+                                        DecLocRgtAbsMin = Val(DsLocTestData.Tables(0).Rows(0).Item("RgtAbsMin").ToString.Trim)
                                     End If
 
                                 Case "RgtAbsMax"
-                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("RgtAbsMax").ToString.Trim) Then
+                                    If Val(StrLocInsertValues) <> Val(DsLocTestData.Tables(0).Rows(0).Item("RgtAbsMax").ToString.Trim) Then
                                         DecLocRgtAbsMax = Val(StrLocInsertValues)
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("RgtAbsMax").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("RgtAbsMax").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        DecLocRgtAbsMax = Val(DsLocTestData.Tables(0).Rows(RowIndex).Item("RgtAbsMax").ToString.Trim)
+                                        DecLocRgtAbsMax = Val(DsLocTestData.Tables(0).Rows(0).Item("RgtAbsMax").ToString.Trim)
                                     End If
 
                                 Case "AutoRerun"
@@ -481,12 +481,12 @@ Partial Public Class FrmLoadDefaultPara
                                     If StrLocInsertValues = 1 Then
                                         BlnLocAutoRerun = True
                                     End If
-                                    If BlnLocAutoRerun.ToString.ToUpper <> DsLocTestData.Tables(0).Rows(RowIndex).Item("AutoRerun").ToString.Trim.ToUpper And IntPubOverwriteWeakParam = 1 Then
+                                    If BlnLocAutoRerun.ToString.ToUpper <> DsLocTestData.Tables(0).Rows(0).Item("AutoRerun").ToString.Trim.ToUpper And IntPubOverwriteWeakParam = 1 Then
                                         BlnLocAutoRerun = StrLocInsertValues
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("AutoRerun").ToString & " | " & StrLocInsertValues)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("AutoRerun").ToString & " | " & StrLocInsertValues)
                                         BlnLocOverwrite = True
                                     Else
-                                        BlnLocAutoRerun = DsLocTestData.Tables(0).Rows(RowIndex).Item("AutoRerun").ToString.Trim
+                                        BlnLocAutoRerun = DsLocTestData.Tables(0).Rows(0).Item("AutoRerun").ToString.Trim
                                     End If
                                 Case "RID1"
 
@@ -510,12 +510,12 @@ Partial Public Class FrmLoadDefaultPara
 
                                 Case "OnlineCalib"
 
-                                    BlnLocOnlineCalib = DsLocTestData.Tables(0).Rows(RowIndex).Item("OnlineCalib").ToString.Trim
+                                    BlnLocOnlineCalib = DsLocTestData.Tables(0).Rows(0).Item("OnlineCalib").ToString.Trim
 
                                 Case "CuvetteWash"
 
                                     If DsLocTestData.Tables(0).Columns.Contains(StrLocTestParaCheck) = True Then
-                                        BlnLocCuvetteWash = DsLocTestData.Tables(0).Rows(RowIndex).Item("CuvetteWash").ToString.Trim
+                                        BlnLocCuvetteWash = DsLocTestData.Tables(0).Rows(0).Item("CuvetteWash").ToString.Trim
                                     End If
 
                                 Case "UnitName"
@@ -523,7 +523,7 @@ Partial Public Class FrmLoadDefaultPara
                                     DsLoctblUnit = New DataSet
                                     ReDim SqlParam(4)
 
-                                    If StrLocInsertValues <> DsLocTestData.Tables(0).Rows(RowIndex).Item("UnitName").ToString And IntPubOverwriteWeakParam = 1 Then
+                                    If StrLocInsertValues <> DsLocTestData.Tables(0).Rows(0).Item("UnitName").ToString And IntPubOverwriteWeakParam = 1 Then
                                         'getting the UnitCode
                                         ClsDB_OFFLINE.FunPubGetDataSet(DsLoctblUnit, "SELECT UNITCODE FROM TBLUNITS WHERE UNITNAME='" & StrLocInsertValues.Replace("'", "''") & "' AND UnitValid = 1", "")
                                         If DsLoctblUnit.Tables(0).Rows.Count > 0 Then
@@ -545,14 +545,14 @@ Partial Public Class FrmLoadDefaultPara
                                         End If
                                         StrLocUnitCodes = IntLocUnitCode
                                         StrLocUnitNames = StrLocInsertValues
-                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("UnitName").ToString & " | " & StrLocInsertValues & " | UnitCode : " & StrLocUnitCodes)
+                                        ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("UnitName").ToString & " | " & StrLocInsertValues & " | UnitCode : " & StrLocUnitCodes)
                                     Else
-                                        StrLocUnitNames = DsLocTestData.Tables(0).Rows(RowIndex).Item("UnitName").ToString.Trim
-                                        StrLocUnitCodes = DsLocTestData.Tables(0).Rows(RowIndex).Item("UnitCode").ToString.Trim
+                                        StrLocUnitNames = DsLocTestData.Tables(0).Rows(0).Item("UnitName").ToString.Trim
+                                        StrLocUnitCodes = DsLocTestData.Tables(0).Rows(0).Item("UnitCode").ToString.Trim
                                     End If
                                 Case "NoOfTestsLowVol"
                                     If DsLocTestData.Tables(0).Columns.Contains(StrLocTestParaCheck) = True Then
-                                        IntLocNoOfTestsLowVol = DsLocTestData.Tables(0).Rows(RowIndex).Item("NoOfTestsLowVol").ToString.Trim
+                                        IntLocNoOfTestsLowVol = DsLocTestData.Tables(0).Rows(0).Item("NoOfTestsLowVol").ToString.Trim
                                     End If
                                 Case "SplDiluent"
                                     BlnLocNoSplDiluent = False
@@ -560,22 +560,22 @@ Partial Public Class FrmLoadDefaultPara
                                         BlnLocNoSplDiluent = True
                                     End If
                                     If DsLocTestData.Tables(0).Columns.Contains(StrLocTestParaCheck) = True Then
-                                        If BlnLocNoSplDiluent.ToString.ToUpper <> DsLocTestData.Tables(0).Rows(RowIndex).Item("SplDiluent").ToString.Trim.ToUpper And IntPubOverwriteWeakParam = 1 Then
+                                        If BlnLocNoSplDiluent.ToString.ToUpper <> DsLocTestData.Tables(0).Rows(0).Item("SplDiluent").ToString.Trim.ToUpper And IntPubOverwriteWeakParam = 1 Then
                                             BlnLocNoSplDiluent = Not (Val(StrLocInsertValues) = 0)
-                                            ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("SplDiluent").ToString & " | " & StrLocInsertValues)
+                                            ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("SplDiluent").ToString & " | " & StrLocInsertValues)
                                             BlnLocOverwrite = True
                                         Else
-                                            BlnLocNoSplDiluent = DsLocTestData.Tables(0).Rows(RowIndex).Item("SplDiluent").ToString.Trim
+                                            BlnLocNoSplDiluent = DsLocTestData.Tables(0).Rows(0).Item("SplDiluent").ToString.Trim
                                         End If
                                     End If
                                 Case "TestParaVerNo"
                                     If DsLocTestData.Tables(0).Columns.Contains(StrLocTestParaCheck) = True Then
-                                        If StrLocInsertValues.Trim.ToUpper <> DsLocTestData.Tables(0).Rows(RowIndex).Item("TestParaVerNo").ToString.Trim.ToUpper Then
+                                        If StrLocInsertValues.Trim.ToUpper <> DsLocTestData.Tables(0).Rows(0).Item("TestParaVerNo").ToString.Trim.ToUpper Then
                                             StrLocTestParaVerNo = StrLocInsertValues
-                                            ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(RowIndex).Item("TestParaVerNo").ToString & " | " & StrLocInsertValues)
+                                            ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("TestParaVerNo").ToString & " | " & StrLocInsertValues)
                                             BlnLocOverwrite = True
                                         Else
-                                            StrLocTestParaVerNo = DsLocTestData.Tables(0).Rows(RowIndex).Item("TestParaVerNo").ToString.Trim
+                                            StrLocTestParaVerNo = DsLocTestData.Tables(0).Rows(0).Item("TestParaVerNo").ToString.Trim
                                         End If
                                     End If
                             End Select
@@ -665,14 +665,70 @@ Partial Public Class FrmLoadDefaultPara
                             'Updating TblTestInit
                             If IntPriInsertRecordInInit = 1 Then
 
-                                StrLocSQLQuery = "Update TblTestInit set TestCode = '" & IntLocTestCode & "'" & ",TestName= '" & StrLocTestdts & "'" & ",TestReportName= '" & StrLocTstRptName & "'" & ",TestHostName= '" & StrLocTstHstName & "'" & ",UnitCode= '" & StrLocUnitCodes & "'" & ",TestType= '" & ChrLocTestType & "'" & ",ReagentsUsed= '" & IntLocReagentsUsed & "'" & ",SampleVolumeType= 'N' " & ",CurveCode= '" & IntLocCurveCode & "'" & ",TestReplicates= '" & IntLocTestReplicates & "' , StdReplicates= '" & IntLocStdReplicates & "',ControlReplicates= '" & IntLocCntrlReplicates & "'" & ",M1Start= '" & IntLocM1Start & "' , M1End= '" & IntLocM1End & "' , M2Start= '" & IntLocM2Start & "' , M2End= '" & IntLocM2End & "'" & ",FlexM2Start= '" & IntLocFlexM2Start & "' ,FlexM2End= '" & IntLocFlexM2End & "'" & ",Wavelength1= '" & IntLocWavelength1 & "' ,Wavelength2= '" & IntLocWavelength2 & "'" & ",MethodCode= '" & IntLocMethodCode & "'" & ",ProzoneValue= '" & IntLocProzoneValue & "'" & ",ProzoneDirection= '" & IntLocProzoneDirection & "' , AbsPerMinute= '" & DblLocDeltaAbsPerMin & "'" & ",ControlInterval= '" & IntLocControInterval & "'" & ",DecimalPlaces= '" & IntLocDecimalPlaces & "'" & ",TechnicalMin= '" & DblLocTechMin & "' ,TechnicalMax= '" & DblLocTechMax & "'" & ",LinearityLimit= '" & IntLocLinearityLimit & "'" & ",CoefficientA= '" & DblLocCoeffA & "' ,CoefficientB= '" & DblLocCoeffB & "'" & ",DisplaySequence= '" & DsLocTestData.Tables(0).Rows(0).Item("DisplaySequence").ToString & "'" & ",ProcessSequence= '" & DsLocTestData.Tables(0).Rows(0).Item("ProcessSequence").ToString & "'" & ",ControlValid= 1 ,OpenChannelTest= 1,TestValid= 1 " & ",ReactionAbsDirection= '" & IntLocReactionAbsDirection & "'" & ",ReactionAbsLimit= '" & DecLocReactionAbsLimit & "'" & ",AcceptableLimit= '" & IIf(DsLocTestData.Tables(0).Rows(0).Item("AcceptableLimit").ToString = "", 0, DsLocTestData.Tables(0).Rows(0).Item("AcceptableLimit").ToString) & "'" & ",DuplicateLimit= '" & IIf(DsLocTestData.Tables(0).Rows(0).Item("DuplicateLimit").ToString = "", 0, DsLocTestData.Tables(0).Rows(0).Item("DuplicateLimit").ToString) & "'" & ",ControlIntCount= 0" & ",RgtAbsMin= '" & DecLocRgtAbsMin & "',RgtAbsMax= '" & DecLocRgtAbsMax & "'" & ",AutoRerun= '" & BlnLocAutoRerun & "',CalibFlag= '" & ChrLocLastCalibFlag & "'" & ",OnlineCalib= '" & BlnLocOnlineCalib & "' ,CuvetteWash = '" & ChrLocLastCalibFlag & "'" & ",TestParaVerNo= '" & StrLocTestParaVerNo & "'" & ",NoOfTestsLowVol = '" & ChrLocLastCalibFlag & " ' , SplDiluent ='" & ChrLocLastCalibFlag & "'" & "where testname= '" & DsLocTestData.Tables(0).Rows(0).Item("TestName").ToString & "' and reagentcode='" & DSLocXMLData.Tables(0).Rows(0).Item("ReagentCode").ToString & "' "
+                                StrLocSQLQuery = "Update TblTestInit set TestCode = @TestCode,TestName= @TestName,TestReportName= @TestReportName,TestHostName= @TestHostName,UnitCode= @UnitCode" & _
+                                    ",TestType= @TestType,ReagentsUsed= @ReagentsUsed,SampleVolumeType= 'N' ,CurveCode= @CurveCode,TestReplicates= @TestReplicates , StdReplicates= @StdReplicates,ControlReplicates= @ControlReplicates" & _
+                                    ",M1Start= @M1Start , M1End= @M1End , M2Start= @M2Start , M2End= @M2End,FlexM2Start= @FlexM2Start ,FlexM2End= @FlexM2End,Wavelength1= @Wavelength1 ,Wavelength2= @Wavelength2" & _
+                                    ",MethodCode= @MethodCode,ProzoneValue= @ProzoneValue,ProzoneDirection= @ProzoneDirection , AbsPerMinute= @AbsPerMinute,ControlInterval= @ControlInterval,DecimalPlaces= @DecimalPlaces" & _
+                                    ",TechnicalMin= @TechnicalMin ,TechnicalMax= @TechnicalMax,LinearityLimit= @LinearityLimit,CoefficientA= @CoefficientA ,CoefficientB= @CoefficientB" & _
+                                    ",DisplaySequence= @DisplaySequence,ProcessSequence= @ProcessSequence,ControlValid= 1 ,OpenChannelTest= 1,TestValid= 1 ,ReactionAbsDirection= @ReactionAbsDirection,ReactionAbsLimit= @ReactionAbsLimit" & _
+                                    ",AcceptableLimit= @AcceptableLimit,DuplicateLimit= @DuplicateLimit,ControlIntCount= 0,RgtAbsMin= @RgtAbsMin,RgtAbsMax= @RgtAbsMax,AutoRerun= @AutoRerun,CalibFlag= @CalibFlag" & _
+                                    ",OnlineCalib= @OnlineCalib ,CuvetteWash = @CuvetteWash,TestParaVerNo= @TestParaVerNo,NoOfTestsLowVol = @NoOfTestsLowVol , SplDiluent = @SplDiluent" & _
+                                    " where testname= @WhereTestName and reagentcode= @WhereReagentCode "
+                                ReDim SqlParamTblTest(46)
+                                SqlParamTblTest(0) = New SqlClient.SqlParameter("@TestCode", IntLocTestCode)
+                                SqlParamTblTest(1) = New SqlClient.SqlParameter("@TestName", StrLocTestdts)
+                                SqlParamTblTest(2) = New SqlClient.SqlParameter("@TestReportName", StrLocTstRptName)
+                                SqlParamTblTest(3) = New SqlClient.SqlParameter("@TestHostName", StrLocTstHstName)
+                                SqlParamTblTest(4) = New SqlClient.SqlParameter("@UnitCode", StrLocUnitCodes)
+                                SqlParamTblTest(5) = New SqlClient.SqlParameter("@TestType", ChrLocTestType)
+                                SqlParamTblTest(6) = New SqlClient.SqlParameter("@ReagentsUsed", IntLocReagentsUsed)
+                                SqlParamTblTest(7) = New SqlClient.SqlParameter("@CurveCode", IntLocCurveCode)
+                                SqlParamTblTest(8) = New SqlClient.SqlParameter("@TestReplicates", IntLocTestReplicates)
+                                SqlParamTblTest(9) = New SqlClient.SqlParameter("@StdReplicates", IntLocStdReplicates)
+                                SqlParamTblTest(10) = New SqlClient.SqlParameter("@ControlReplicates", IntLocCntrlReplicates)
+                                SqlParamTblTest(11) = New SqlClient.SqlParameter("@M1Start", IntLocM1Start)
+                                SqlParamTblTest(12) = New SqlClient.SqlParameter("@M1End", IntLocM1End)
+                                SqlParamTblTest(13) = New SqlClient.SqlParameter("@M2Start", IntLocM2Start)
+                                SqlParamTblTest(14) = New SqlClient.SqlParameter("@M2End", IntLocM2End)
+                                SqlParamTblTest(15) = New SqlClient.SqlParameter("@FlexM2Start", IntLocFlexM2Start)
+                                SqlParamTblTest(16) = New SqlClient.SqlParameter("@FlexM2End", IntLocFlexM2End)
+                                SqlParamTblTest(17) = New SqlClient.SqlParameter("@Wavelength1", IntLocWavelength1)
+                                SqlParamTblTest(18) = New SqlClient.SqlParameter("@Wavelength2", IntLocWavelength2)
+                                SqlParamTblTest(19) = New SqlClient.SqlParameter("@MethodCode", IntLocMethodCode)
+                                SqlParamTblTest(20) = New SqlClient.SqlParameter("@ProzoneValue", IntLocProzoneValue)
+                                SqlParamTblTest(21) = New SqlClient.SqlParameter("@ProzoneDirection", IntLocProzoneDirection)
+                                SqlParamTblTest(22) = New SqlClient.SqlParameter("@AbsPerMinute", DblLocDeltaAbsPerMin)
+                                SqlParamTblTest(23) = New SqlClient.SqlParameter("@ControlInterval", IntLocControInterval)
+                                SqlParamTblTest(24) = New SqlClient.SqlParameter("@DecimalPlaces", IntLocDecimalPlaces)
+                                SqlParamTblTest(25) = New SqlClient.SqlParameter("@TechnicalMin", DblLocTechMin)
+                                SqlParamTblTest(26) = New SqlClient.SqlParameter("@TechnicalMax", DblLocTechMax)
+                                SqlParamTblTest(27) = New SqlClient.SqlParameter("@LinearityLimit", IntLocLinearityLimit)
+                                SqlParamTblTest(28) = New SqlClient.SqlParameter("@CoefficientA", DblLocCoeffA)
+                                SqlParamTblTest(29) = New SqlClient.SqlParameter("@CoefficientB", DblLocCoeffB)
+                                SqlParamTblTest(30) = New SqlClient.SqlParameter("@DisplaySequence", DsLocTestData.Tables(0).Rows(0).Item("DisplaySequence").ToString)
+                                SqlParamTblTest(31) = New SqlClient.SqlParameter("@ProcessSequence", DsLocTestData.Tables(0).Rows(0).Item("ProcessSequence").ToString)
+                                SqlParamTblTest(32) = New SqlClient.SqlParameter("@ReactionAbsDirection", IntLocReactionAbsDirection)
+                                SqlParamTblTest(33) = New SqlClient.SqlParameter("@ReactionAbsLimit", DecLocReactionAbsLimit)
+                                SqlParamTblTest(34) = New SqlClient.SqlParameter("@AcceptableLimit", IIf(DsLocTestData.Tables(0).Rows(0).Item("AcceptableLimit").ToString = "", 0, DsLocTestData.Tables(0).Rows(0).Item("AcceptableLimit").ToString))
+                                SqlParamTblTest(35) = New SqlClient.SqlParameter("@DuplicateLimit", IIf(DsLocTestData.Tables(0).Rows(0).Item("DuplicateLimit").ToString = "", 0, DsLocTestData.Tables(0).Rows(0).Item("DuplicateLimit").ToString))
+                                SqlParamTblTest(36) = New SqlClient.SqlParameter("@RgtAbsMin", DecLocRgtAbsMin)
+                                SqlParamTblTest(37) = New SqlClient.SqlParameter("@RgtAbsMax", DecLocRgtAbsMax)
+                                SqlParamTblTest(38) = New SqlClient.SqlParameter("@AutoRerun", BlnLocAutoRerun)
+                                SqlParamTblTest(39) = New SqlClient.SqlParameter("@CalibFlag", ChrLocLastCalibFlag)
+                                SqlParamTblTest(40) = New SqlClient.SqlParameter("@OnlineCalib", BlnLocOnlineCalib)
+                                SqlParamTblTest(41) = New SqlClient.SqlParameter("@CuvetteWash", BlnLocCuvetteWash)
+                                SqlParamTblTest(42) = New SqlClient.SqlParameter("@TestParaVerNo", StrLocTestParaVerNo)
+                                SqlParamTblTest(43) = New SqlClient.SqlParameter("@NoOfTestsLowVol", IntLocNoOfTestsLowVol)
+                                SqlParamTblTest(44) = New SqlClient.SqlParameter("@SplDiluent", BlnLocNoSplDiluent)
+                                SqlParamTblTest(45) = New SqlClient.SqlParameter("@WhereTestName", DsLocTestData.Tables(0).Rows(0).Item("TestName").ToString)
+                                SqlParamTblTest(46) = New SqlClient.SqlParameter("@WhereReagentCode", DSLocXMLData.Tables(0).Rows(RowIndex).Item("ReagentCode").ToString)
                                 CheckMsg = ""
                                 CheckMsg = FunPriReturnUpdateSQL(StrLocSQLQuery, "TblTestInit")
                                 If CheckMsg <> "" Then
                                     StrLocSQLQuery = CheckMsg
                                 End If
 
-                                If ClsDB_OFFLINE.FunPubInsertUpdateDelete(StrLocSQLQuery) = True Then
+                                If ClsDB_OFFLINE.FunPubInsertUpdateDelete(StrLocSQLQuery, SqlParamTblTest) = True Then
                                     ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Updated In database: TBLTESTINIT " & " Test Name- " & StrLocTestdts & "  ")
                                 Else
                                     Return False
@@ -763,6 +819,9 @@ Partial Public Class FrmLoadDefaultPara
                         Else
                             If DsDBStrcture.Tables("StpInsertDefaultParameter").Select("PARAMETER_NAME='@BitSplDiluent'").Length > 0 Then
                                 AbsMsg = Convert.ToString(DSLocXMLData.Tables("T").Rows(RowIndex)("TestName")) & ": Upload Test is Terminated." & "ENC File Not Compliant with Current MultiXL Version."
+                                FunPriDisplayMessage(AbsMsg, 0)
+                                FunPubOpenFileToWrite(StrLocTestParaLogFileName, AbsMsg)
+                                Return False
                             End If
                         End If
 
@@ -772,6 +831,9 @@ Partial Public Class FrmLoadDefaultPara
                         Else
                             If DsDBStrcture.Tables("StpInsertDefaultParameter").Select("PARAMETER_NAME='@TestParaVerNo'").Length > 0 Then
                                 AbsMsg = Convert.ToString(DSLocXMLData.Tables("T").Rows(RowIndex)("TestName")) & ": Upload Test is Terminated." & "ENC File Not Compliant with Current MultiXL Version."
+                                FunPriDisplayMessage(AbsMsg, 0)
+                                FunPubOpenFileToWrite(StrLocTestParaLogFileName, AbsMsg)
+                                Return False
                             End If
                         End If
 

@@ -454,27 +454,49 @@ Partial Public Class FrmLoadDefaultPara
                             StrLocSQLStringInit = ""
 
                             StrLocSQLStringInit = "UPDATE TblTestVolumesInit SET " & _
-                            " SampleVolumeNormal = " & StrLocSampVolNormal & "  " & _
-                            ",SampleVolumeIncre = " & StrLocSampVolIncre & " " & _
-                            ",SampleVolumeDecre = " & StrLocSampVolDecre & "  " & _
-                            ",StandardVolume = " & StrLocStdVol & " " & _
-                            ",Reagent1Volume = " & StrLocReagent1Vol & "" & _
-                            ",Reagent2Volume = " & StrLocReagent2Vol & " " & _
-                            ",Reagent3Volume = " & StrLocReagent3Vol & "  " & _
-                            ",Reagent4Volume = " & StrLocReagent4Vol & " " & _
-                            ",DiluentRatioNormal = " & StrLocDilRatioNormal & "  " & _
-                            ",DiluentRatioIncre= " & StrLocDilRatioIncre & " " & _
-                            ",DiluentRatioDecre = " & StrLocDilRatioDecre & " " & _
-                            ",DiluentRatioStandard = " & StrLocDilRatioStdVolume & " " & _
-                             ",R1StirrerSpeed = " & StrLocR1StirrerSpeed & " " & _
-                            ",R2StirrerSpeed = " & StrLocR2StirrerSpeed & " " & _
-                             ",R3StirrerSpeed = " & StrLocR3StirrerSpeed & "  " & _
-                              ",R4StirrerSpeed = " & StrLocR4StirrerSpeed & " " & _
-                              ",DilForCalib = " & ByteLocDilForCalib & " " & _
-                            ",CreatedOn = '" & Date.Now & "',ModifiedOn ='" & Date.Now & "' " & _
-                            ",ModifiedBy = " & IntPubPersonCode & "  WHERE  " & _
-                            "TESTcode ='" & IntLocTestCode & "' and " & _
-                            "SampleTypeCode ='" & StrLocSampTypCode & "'  "
+                            " SampleVolumeNormal = @SampleVolumeNormal  " & _
+                            ",SampleVolumeIncre = @SampleVolumeIncre " & _
+                            ",SampleVolumeDecre = @SampleVolumeDecre  " & _
+                            ",StandardVolume = @StandardVolume " & _
+                            ",Reagent1Volume = @Reagent1Volume" & _
+                            ",Reagent2Volume = @Reagent2Volume " & _
+                            ",Reagent3Volume = @Reagent3Volume  " & _
+                            ",Reagent4Volume = @Reagent4Volume " & _
+                            ",DiluentRatioNormal = @DiluentRatioNormal  " & _
+                            ",DiluentRatioIncre= @DiluentRatioIncre " & _
+                            ",DiluentRatioDecre = @DiluentRatioDecre " & _
+                            ",DiluentRatioStandard = @DiluentRatioStandard " & _
+                             ",R1StirrerSpeed = @R1StirrerSpeed " & _
+                            ",R2StirrerSpeed = @R2StirrerSpeed " & _
+                             ",R3StirrerSpeed = @R3StirrerSpeed  " & _
+                              ",R4StirrerSpeed = @R4StirrerSpeed " & _
+                              ",DilForCalib = @DilForCalib " & _
+                            ",CreatedOn = @Now,ModifiedOn = @Now " & _
+                            ",ModifiedBy = @ModifiedBy  WHERE  " & _
+                            "TESTcode = @TestCode and " & _
+                            "SampleTypeCode = @SampleTypeCode  "
+                            ReDim ArrLocSqlParam(20)
+                            ArrLocSqlParam(0) = New SqlParameter("@SampleVolumeNormal", StrLocSampVolNormal)
+                            ArrLocSqlParam(1) = New SqlParameter("@SampleVolumeIncre", StrLocSampVolIncre)
+                            ArrLocSqlParam(2) = New SqlParameter("@SampleVolumeDecre", StrLocSampVolDecre)
+                            ArrLocSqlParam(3) = New SqlParameter("@StandardVolume", StrLocStdVol)
+                            ArrLocSqlParam(4) = New SqlParameter("@Reagent1Volume", StrLocReagent1Vol)
+                            ArrLocSqlParam(5) = New SqlParameter("@Reagent2Volume", StrLocReagent2Vol)
+                            ArrLocSqlParam(6) = New SqlParameter("@Reagent3Volume", StrLocReagent3Vol)
+                            ArrLocSqlParam(7) = New SqlParameter("@Reagent4Volume", StrLocReagent4Vol)
+                            ArrLocSqlParam(8) = New SqlParameter("@DiluentRatioNormal", StrLocDilRatioNormal)
+                            ArrLocSqlParam(9) = New SqlParameter("@DiluentRatioIncre", StrLocDilRatioIncre)
+                            ArrLocSqlParam(10) = New SqlParameter("@DiluentRatioDecre", StrLocDilRatioDecre)
+                            ArrLocSqlParam(11) = New SqlParameter("@DiluentRatioStandard", StrLocDilRatioStdVolume)
+                            ArrLocSqlParam(12) = New SqlParameter("@R1StirrerSpeed", StrLocR1StirrerSpeed)
+                            ArrLocSqlParam(13) = New SqlParameter("@R2StirrerSpeed", StrLocR2StirrerSpeed)
+                            ArrLocSqlParam(14) = New SqlParameter("@R3StirrerSpeed", StrLocR3StirrerSpeed)
+                            ArrLocSqlParam(15) = New SqlParameter("@R4StirrerSpeed", StrLocR4StirrerSpeed)
+                            ArrLocSqlParam(16) = New SqlParameter("@DilForCalib", ByteLocDilForCalib)
+                            ArrLocSqlParam(17) = New SqlParameter("@Now", Date.Now)
+                            ArrLocSqlParam(18) = New SqlParameter("@ModifiedBy", IntPubPersonCode)
+                            ArrLocSqlParam(19) = New SqlParameter("@TestCode", IntLocTestCode)
+                            ArrLocSqlParam(20) = New SqlParameter("@SampleTypeCode", StrLocSampTypCode)
 
                             StrLocUpdateSQLString = ""
                             ' A non-empty result replaces the statement built above. An empty
@@ -486,7 +508,7 @@ Partial Public Class FrmLoadDefaultPara
 
                             ' A failed Init update is neither logged nor treated as a failure. The
                             ' loop goes on to the next sample.
-                            If ClsDB_OFFLINE.FunPubInsertUpdateDelete(StrLocSQLStringInit) Then
+                            If ClsDB_OFFLINE.FunPubInsertUpdateDelete(StrLocSQLStringInit, ArrLocSqlParam) Then
                                 FunPubOpenFileToWrite(StrLocTestParaLogFileName, StrLocLogFileName & "| Updated In database: TBLTESTVOLUMESINIT " & _
                                                       " For Test Code- " & IntLocTestCode & "   Sample Type Code- " & StrLocSampTypCode)
                             End If
@@ -575,26 +597,31 @@ Partial Public Class FrmLoadDefaultPara
                              ",DiluentRatioStandard " & _
                              " ,R1StirrerSpeed,R2StirrerSpeed,R3StirrerSpeed,R4StirrerSpeed,DilForCalib,CreatedOn" & _
                              ",ModifiedOn,ModifiedBy)" & _
-                             " VALUES( " & IntLocTestCode & " ," & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("SampleTypeCode")) & " ," & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("SampleVolumeNormal")) & " , " & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("SampleVolumeIncre")) & " , " & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("SampleVolumeDecre")) & " ," & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("StandardVolume")) & " , " & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("Reagent1Volume")) & " ," & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("Reagent2Volume")) & " ," & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("Reagent3Volume")) & " ,  " & _
-                             " " & Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("Reagent4Volume")) & " ," & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("DiluentRatioNormal")) & "  ," & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("DiluentRatioIncre")) & " , " & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("DiluentRatioDecre")) & " , " & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("DiluentRatioStandard")) & "," & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("R1StirrerSpeed")) & " , " & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("R2StirrerSpeed")) & " , " & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("R3StirrerSpeed")) & " , " & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("R4StirrerSpeed")) & " , " & _
-                             Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("DilForCalib")) & " ,'" & Date.Now & " ' ,'" & Date.Now & " ' ," & _
-                             IntPubPersonCode & "  )"
+                             " VALUES( @TestCode ,@SampleTypeCode ,@SampleVolumeNormal , @SampleVolumeIncre , @SampleVolumeDecre ,@StandardVolume , @Reagent1Volume ,@Reagent2Volume ,@Reagent3Volume , " & _
+                             " @Reagent4Volume ,@DiluentRatioNormal  ,@DiluentRatioIncre , @DiluentRatioDecre , @DiluentRatioStandard,@R1StirrerSpeed , @R2StirrerSpeed , @R3StirrerSpeed , @R4StirrerSpeed , " & _
+                             " @DilForCalib ,@Now ,@Now ,@ModifiedBy  )"
+                            ReDim ArrLocSqlParam(20)
+                            ArrLocSqlParam(0) = New SqlParameter("@TestCode", IntLocTestCode)
+                            ArrLocSqlParam(1) = New SqlParameter("@SampleTypeCode", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("SampleTypeCode")))
+                            ArrLocSqlParam(2) = New SqlParameter("@SampleVolumeNormal", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("SampleVolumeNormal")))
+                            ArrLocSqlParam(3) = New SqlParameter("@SampleVolumeIncre", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("SampleVolumeIncre")))
+                            ArrLocSqlParam(4) = New SqlParameter("@SampleVolumeDecre", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("SampleVolumeDecre")))
+                            ArrLocSqlParam(5) = New SqlParameter("@StandardVolume", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("StandardVolume")))
+                            ArrLocSqlParam(6) = New SqlParameter("@Reagent1Volume", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("Reagent1Volume")))
+                            ArrLocSqlParam(7) = New SqlParameter("@Reagent2Volume", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("Reagent2Volume")))
+                            ArrLocSqlParam(8) = New SqlParameter("@Reagent3Volume", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("Reagent3Volume")))
+                            ArrLocSqlParam(9) = New SqlParameter("@Reagent4Volume", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("Reagent4Volume")))
+                            ArrLocSqlParam(10) = New SqlParameter("@DiluentRatioNormal", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("DiluentRatioNormal")))
+                            ArrLocSqlParam(11) = New SqlParameter("@DiluentRatioIncre", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("DiluentRatioIncre")))
+                            ArrLocSqlParam(12) = New SqlParameter("@DiluentRatioDecre", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("DiluentRatioDecre")))
+                            ArrLocSqlParam(13) = New SqlParameter("@DiluentRatioStandard", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("DiluentRatioStandard")))
+                            ArrLocSqlParam(14) = New SqlParameter("@R1StirrerSpeed", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("R1StirrerSpeed")))
+                            ArrLocSqlParam(15) = New SqlParameter("@R2StirrerSpeed", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("R2StirrerSpeed")))
+                            ArrLocSqlParam(16) = New SqlParameter("@R3StirrerSpeed", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("R3StirrerSpeed")))
+                            ArrLocSqlParam(17) = New SqlParameter("@R4StirrerSpeed", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("R4StirrerSpeed")))
+                            ArrLocSqlParam(18) = New SqlParameter("@DilForCalib", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("DilForCalib")))
+                            ArrLocSqlParam(19) = New SqlParameter("@Now", Date.Now)
+                            ArrLocSqlParam(20) = New SqlParameter("@ModifiedBy", IntPubPersonCode)
 
                             StrLocInsertSQLString = ""
                             ' A non-empty result replaces the statement built above. An empty
@@ -604,7 +631,7 @@ Partial Public Class FrmLoadDefaultPara
                                 StrLocSQLStringInit = StrLocInsertSQLString
                             End If
 
-                            If ClsDB_OFFLINE.FunPubInsertUpdateDelete(StrLocSQLStringInit) Then
+                            If ClsDB_OFFLINE.FunPubInsertUpdateDelete(StrLocSQLStringInit, ArrLocSqlParam) Then
                                 FunPubOpenFileToWrite(StrLocTestParaLogFileName, StrLocLogFileName & "| Inserted In database: TBLTESTVOLUMESINIT " & _
                                                 " For Test Code- " & IntLocTestCode & "   Sample Type Code- " & Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("SampleTypeCode")))
                             End If

@@ -138,12 +138,9 @@ Partial Public Class FrmLoadDefaultPara
                     BlnLocInsertFlagInInit = True
                 End If
 
-                ' A key found in either table takes this branch, so the insert path runs only when
-                ' neither TblTestReferenceRanges nor TblTestReferenceRangesInit holds it. When
-                ' only the Init table has the key, the column loop below does nothing and the
-                ' change flag stays False. That Init row is neither updated nor copied into the
-                ' main table.
-                If DSLocWorkingDataSet.Tables(0).Rows.Count > 0 Or DSLocWorkingDataSetInit.Tables(0).Rows.Count > 0 Then
+                ' A key found in TblTestReferenceRanges takes this branch. A key that only the Init
+                ' table holds takes the insert path, which adds it to the main table.
+                If DSLocWorkingDataSet.Tables(0).Rows.Count > 0 Then
                     'Its used for update operation for both table
                     For IntLocCounter2 = 0 To DSLocXMLData.Tables("TR").Columns.Count - 1
                         StrLocXmlValue = DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item(IntLocCounter2).ToString.Trim()
@@ -276,20 +273,31 @@ Partial Public Class FrmLoadDefaultPara
                             ' import carries on, unlike a stored procedure failure above.
                             If BlnLocInsertFlagInInit = True Then
 
-                                StrQuery = "Update TblTestReferenceRangesInit  Set MinRange = " & NumLocMinRangeTemp & _
-                                                ",MaxRange = " & NumLocMaxRangeTemp & _
-                                                ",BufferMin = " & NumLocBufferMin & _
-                                                ",BufferMax=" & NumLocBufferMax & _
-                                                ",PanicMin=" & NumLocPanicMin & _
-                                                ",PanicMax=" & NumLocPanicMax & _
-                                                " Where TestCode = " & IntLocTestCode & _
-                                                " and SampleTypeCode = " & IntLocSampleTypeCodeTemp & _
-                                                " and RangeCode = " & IntLocRangeCodeTemp & _
-                                                " and Gender = " & IntLocGenderTemp
+                                StrQuery = "Update TblTestReferenceRangesInit  Set MinRange = @MinRange" & _
+                                                ",MaxRange = @MaxRange" & _
+                                                ",BufferMin = @BufferMin" & _
+                                                ",BufferMax=@BufferMax" & _
+                                                ",PanicMin=@PanicMin" & _
+                                                ",PanicMax=@PanicMax" & _
+                                                " Where TestCode = @TestCode" & _
+                                                " and SampleTypeCode = @SampleTypeCode" & _
+                                                " and RangeCode = @RangeCode" & _
+                                                " and Gender = @Gender"
+                                ReDim SPRParaArray(9)
+                                SPRParaArray(0) = New SqlParameter("@MinRange", NumLocMinRangeTemp)
+                                SPRParaArray(1) = New SqlParameter("@MaxRange", NumLocMaxRangeTemp)
+                                SPRParaArray(2) = New SqlParameter("@BufferMin", NumLocBufferMin)
+                                SPRParaArray(3) = New SqlParameter("@BufferMax", NumLocBufferMax)
+                                SPRParaArray(4) = New SqlParameter("@PanicMin", NumLocPanicMin)
+                                SPRParaArray(5) = New SqlParameter("@PanicMax", NumLocPanicMax)
+                                SPRParaArray(6) = New SqlParameter("@TestCode", IntLocTestCode)
+                                SPRParaArray(7) = New SqlParameter("@SampleTypeCode", IntLocSampleTypeCodeTemp)
+                                SPRParaArray(8) = New SqlParameter("@RangeCode", IntLocRangeCodeTemp)
+                                SPRParaArray(9) = New SqlParameter("@Gender", IntLocGenderTemp)
 
                                 LstrLocUpdate = StrQuery
 
-                                If ClsDB_OFFLINE.FunPubInsertUpdateDelete(LstrLocUpdate) Then
+                                If ClsDB_OFFLINE.FunPubInsertUpdateDelete(LstrLocUpdate, SPRParaArray) Then
                                     FunPubOpenFileToWrite(StrLocTestParaLogFileName, StrLoclogfileforupdatedvalue & "|Overwritten Reference Ranges For Test Code- " & IntLocTestCode & "   Sample Type Code- " & IntLocSampleTypeCodeTemp & " Range Code- " & IntLocRangeCodeTemp & " Gender- " & IntLocGenderTemp)
                                     FunPubOpenFileToWrite(StrLocTestParaLogFileName, StrLoclogfileforupdatedvalue & "| Updated In database: TBLTESTREFERENCERANGESINIT  For Test Code- " & IntLocTestCode & "   Sample Type Code- " & IntLocSampleTypeCodeTemp & " Range Code- " & IntLocRangeCodeTemp & " Gender- " & IntLocGenderTemp)
 
@@ -337,9 +345,21 @@ Partial Public Class FrmLoadDefaultPara
 
                         LstrLocUpdate = "INSERT INTO TblTestReferenceRangesInit " & _
                         "(TestCode,RangeCode,Gender,SampleTypeCode,MinRange,MaxRange,BufferMin, BufferMax, PanicMin, PanicMax, ModifiedBy) " & _
-                        "VALUES(" & IntLocTestCode & " ," & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("RangeCode")) & "," & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("Gender")) & " , " & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("SampleTypeCode")) & " ," & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("MINRANGE")) & " , " & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("MAXRANGE")) & " , " & " " & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("BufferMin")) & ", " & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("BufferMax")) & ", " & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("PanicMin")) & " ," & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("PanicMax")) & "," & IntPubPersonCode & " )"
+                        "VALUES(@TestCode, @RangeCode, @Gender, @SampleTypeCode, @MinRange, @MaxRange, @BufferMin, @BufferMax, @PanicMin, @PanicMax, @ModifiedBy)"
+                        ReDim SPRParaArray(10)
+                        SPRParaArray(0) = New SqlParameter("@TestCode", IntLocTestCode)
+                        SPRParaArray(1) = New SqlParameter("@RangeCode", Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("RangeCode")))
+                        SPRParaArray(2) = New SqlParameter("@Gender", Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("Gender")))
+                        SPRParaArray(3) = New SqlParameter("@SampleTypeCode", Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("SampleTypeCode")))
+                        SPRParaArray(4) = New SqlParameter("@MinRange", Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("MINRANGE")))
+                        SPRParaArray(5) = New SqlParameter("@MaxRange", Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("MAXRANGE")))
+                        SPRParaArray(6) = New SqlParameter("@BufferMin", Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("BufferMin")))
+                        SPRParaArray(7) = New SqlParameter("@BufferMax", Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("BufferMax")))
+                        SPRParaArray(8) = New SqlParameter("@PanicMin", Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("PanicMin")))
+                        SPRParaArray(9) = New SqlParameter("@PanicMax", Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("PanicMax")))
+                        SPRParaArray(10) = New SqlParameter("@ModifiedBy", IntPubPersonCode)
 
-                        If ClsDB_OFFLINE.FunPubInsertUpdateDelete(LstrLocUpdate) Then
+                        If ClsDB_OFFLINE.FunPubInsertUpdateDelete(LstrLocUpdate, SPRParaArray) Then
                             FunPubOpenFileToWrite(StrLocTestParaLogFileName, StrLoclogfileforupdatedvalue & "| Inserted In database: TBLTESTREFERENCERANGESINIT  For Test Code- " & IntLocTestCode & "   Sample Type Code- " & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("SampleTypeCode")) & " Range Code- " & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("RangeCode")) & " Gender- " & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("Gender")))
                         End If
 
@@ -410,9 +430,21 @@ Partial Public Class FrmLoadDefaultPara
 
                         LstrLocUpdate = "INSERT INTO TblTestReferenceRangesInit " & _
                         "(TestCode,RangeCode,Gender,SampleTypeCode,MinRange,MaxRange,BufferMin, BufferMax, PanicMin, PanicMax, ModifiedBy) " & _
-                        "VALUES(" & IntLocTestCode & "," & Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("RangeCode")) & " ," & IntLocGenderTemp & " , " & Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("SampleTypeCode")) & " ," & DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("MINRANGE") & " , " & DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("MAXRANGE") & " , " & " " & DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("BufferMin") & ", " & DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("BufferMax") & ", " & DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("PanicMin") & " ," & DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("PanicMax") & "," & IntPubPersonCode & " )"
+                        "VALUES(@TestCode, @RangeCode, @Gender, @SampleTypeCode, @MinRange, @MaxRange, @BufferMin, @BufferMax, @PanicMin, @PanicMax, @ModifiedBy)"
+                        ReDim SPRParaArray(10)
+                        SPRParaArray(0) = New SqlParameter("@TestCode", IntLocTestCode)
+                        SPRParaArray(1) = New SqlParameter("@RangeCode", Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("RangeCode")))
+                        SPRParaArray(2) = New SqlParameter("@Gender", IntLocGenderTemp)
+                        SPRParaArray(3) = New SqlParameter("@SampleTypeCode", Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("SampleTypeCode")))
+                        SPRParaArray(4) = New SqlParameter("@MinRange", DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("MINRANGE"))
+                        SPRParaArray(5) = New SqlParameter("@MaxRange", DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("MAXRANGE"))
+                        SPRParaArray(6) = New SqlParameter("@BufferMin", DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("BufferMin"))
+                        SPRParaArray(7) = New SqlParameter("@BufferMax", DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("BufferMax"))
+                        SPRParaArray(8) = New SqlParameter("@PanicMin", DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("PanicMin"))
+                        SPRParaArray(9) = New SqlParameter("@PanicMax", DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("PanicMax"))
+                        SPRParaArray(10) = New SqlParameter("@ModifiedBy", IntPubPersonCode)
 
-                        If ClsDB_OFFLINE.FunPubInsertUpdateDelete(LstrLocUpdate) Then
+                        If ClsDB_OFFLINE.FunPubInsertUpdateDelete(LstrLocUpdate, SPRParaArray) Then
                             FunPubOpenFileToWrite(StrLocTestParaLogFileName, StrLoclogfileforupdatedvalue & "| Inserted In database: TBLTESTREFERENCERANGESINIT  For Test Code- " & IntLocTestCode & "   Sample Type Code- " & Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("SampleTypeCode").ToString()) & " Range Code-" & Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("RangeCode").ToString()) & " Gender- " & IntLocGenderTemp)
 
                         End If

@@ -44,6 +44,8 @@ Public Class UploadTestTests
         Parameters.Tables("T").Rows(0)("M2End") = "22"
         Parameters.Tables("TV").Rows(0)("SampleVolumeNormal") = "4.0"
         Parameters.Tables("TR").Rows(0)("MinRange") = "75"
+        Parameters.Tables("T").Rows(0)("TestReportName") = "Patient's glucose"
+        Parameters.Tables("T").Rows(0)("SplDiluent") = "True"
         WriteEnc(Folder, Parameters)
         Dim Lines As List(Of String) = UploadFolder(Folder, Sub(w)
                                                                 w.ChkOverRef.Checked = True
@@ -54,6 +56,8 @@ Public Class UploadTestTests
         Dim Code As String = Scalar("SELECT TestCode FROM TblTest WHERE TestName = 'MODA'")
         Assert.Equal("2", Scalar("SELECT TestReplicates FROM TblTest WHERE TestCode = " & Code))
         Assert.Equal("22", Scalar("SELECT M2End FROM TblTestInit WHERE TestCode = " & Code))
+        Assert.Equal({"Patient's glucose", "True", "20"}, {Scalar("SELECT TestReportName FROM TblTestInit WHERE TestCode = " & Code),
+                      Scalar("SELECT SplDiluent FROM TblTestInit WHERE TestCode = " & Code), Scalar("SELECT NoOfTestsLowVol FROM TblTestInit WHERE TestCode = " & Code)})
         Assert.Equal("4", Scalar("SELECT SampleVolumeNormal FROM TblTestVolumes WHERE TestCode = " & Code))
         Assert.Equal("4", Scalar("SELECT SampleVolumeNormal FROM TblTestVolumesInit WHERE TestCode = " & Code))
         Assert.Equal("75", Scalar("SELECT MinRange FROM TblTestReferenceRanges WHERE Gender = 9 AND TestCode = " & Code))
@@ -62,6 +66,66 @@ Public Class UploadTestTests
         Assert.Contains("Parameter -- TestReplicates | 1 | 2", Log)
         Assert.Contains("Parameter -- SampleVolumeNormal | 3 | 4.0", Log)
         Assert.Contains("Parameter -- MinRange | 70 | 75", Log)
+    End Sub
+
+    <Fact>
+    Public Sub UploadTest_FileWithTwoTests_UpdatesEach()
+        For Each Name As String In {"MULA", "MULB"}
+            Dim Folder As String = NewFolder()
+            WriteEnc(Folder, NewTest(Name, If(Name = "MULA", 15, 16)))
+            UploadFolder(Folder, Sub(w) w.BtnYes.PerformClick())
+        Next
+        Dim Both As DataSet = NewTest("MULA", 15)
+        Both.Tables("T").ImportRow(NewTest("MULB", 16).Tables("T").Rows(0))
+        Both.Tables("T").Rows(1)("TestReplicates") = "2"
+        ' Only the first row is validated, which writes the flags as 1 or 0; the second carries them so.
+        Both.Tables("T").Rows(1)("AutoRerun") = "1"
+        Both.Tables("T").Rows(1)("SplDiluent") = "0"
+        Dim BothFolder As String = NewFolder()
+        WriteEnc(BothFolder, Both)
+        Assert.Equal({"Test Parameters Upload Started.", "Test Parameters Upload Completed."}, UploadFolder(BothFolder, Sub(w)
+                                                                                                                            w.ChkOverWeakParam.Checked = True
+                                                                                                                            w.BtnYes.PerformClick()
+                                                                                                                        End Sub))
+        Assert.Equal({"1", "2", "2"}, {Scalar("SELECT TestReplicates FROM TblTest WHERE TestName = 'MULA'"), Scalar("SELECT TestReplicates FROM TblTest WHERE TestName = 'MULB'"),
+                                       Scalar("SELECT TestReplicates FROM TblTestInit WHERE TestName = 'MULB'")})
+    End Sub
+
+    <Fact>
+    Public Sub UploadTest_UnderADecimalCommaCulture_WritesFractionsIntoTheInitTables()
+        Dim Folder As String = NewFolder()
+        Dim Parameters As DataSet = NewTest("CULA", 17)
+        For Each Value As String() In {New String() {"SampleVolumeNormal", "5,0"}, New String() {"SampleVolumeIncre", "10,0"}, New String() {"SampleVolumeDecre", "0"},
+                                        New String() {"StandardVolume", "5,0"}, New String() {"DiluentRatioNormal", "1.5"}}
+            Parameters.Tables("TV").Rows(0)(Value(0)) = Value(1)
+        Next
+        Parameters.Tables("T").Rows(0)("AutoRerun") = "False"
+        Parameters.Tables("TR").Rows(0)("MinRange") = "70.5"
+        WriteEnc(Folder, Parameters)
+        Dim Culture As Globalization.CultureInfo = Nothing
+        Ui.OnUiThread(Sub()
+                          Culture = Threading.Thread.CurrentThread.CurrentCulture
+                          Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+                      End Sub)
+        Try
+            UploadFolder(Folder, Sub(w) w.BtnYes.PerformClick())
+            Dim Code As String = Scalar("SELECT TestCode FROM TblTest WHERE TestName = 'CULA'")
+            Assert.Equal({"1.5", "70.5", "70.5"}, {Scalar("SELECT DiluentRatioNormal FROM TblTestVolumesInit WHERE TestCode = " & Code),
+                                                   Scalar("SELECT MinRange FROM TblTestReferenceRangesInit WHERE Gender = 9 AND TestCode = " & Code),
+                                                   Scalar("SELECT MinRange FROM TblTestReferenceRangesInit WHERE Gender = 0 AND TestCode = " & Code)})
+            Parameters.Tables("TV").Rows(0)("DiluentRatioNormal") = "2.5"
+            Parameters.Tables("TR").Rows(0)("MinRange") = "75.5"
+            WriteEnc(Folder, Parameters)
+            UploadFolder(Folder, Sub(w)
+                                     w.ChkOverRef.Checked = True
+                                     w.ChkOverWeakParam.Checked = True
+                                     w.BtnYes.PerformClick()
+                                 End Sub)
+            Assert.Equal({"2.5", "75.5"}, {Scalar("SELECT DiluentRatioNormal FROM TblTestVolumesInit WHERE TestCode = " & Code),
+                                           Scalar("SELECT MinRange FROM TblTestReferenceRangesInit WHERE Gender = 9 AND TestCode = " & Code)})
+        Finally
+            Ui.OnUiThread(Sub() Threading.Thread.CurrentThread.CurrentCulture = Culture)
+        End Try
     End Sub
 
     <Fact>
