@@ -107,8 +107,9 @@ Friend Class ClsUSBSettings : Implements System.IDisposable
             psi.CreateNoWindow = True
             psi.WindowStyle = System.Diagnostics.ProcessWindowStyle.Hidden
 
-            Dim p As Process = Process.Start(psi)
-            p.WaitForExit()
+            Using p As Process = Process.Start(psi)
+                p.WaitForExit()
+            End Using
 
             Return True
         Catch
@@ -147,6 +148,7 @@ Friend Class ClsUSBSettings : Implements System.IDisposable
             Dim objRegkey As RegistryKey
             objRegkey = Registry.LocalMachine.OpenSubKey(USBRegpath)
             If objRegkey IsNot Nothing Then
+                objRegkey.Close()
                 USB_BLOCKED_STATUS = True
             Else
                 USB_BLOCKED_STATUS = False
@@ -158,6 +160,7 @@ Friend Class ClsUSBSettings : Implements System.IDisposable
             Dim objRDVDkey As RegistryKey
             objRDVDkey = Registry.LocalMachine.OpenSubKey(DVDRegpath)
             If objRDVDkey IsNot Nothing Then
+                objRDVDkey.Close()
                 DVD_BLOCKED_STATUS = True
             Else
                 DVD_BLOCKED_STATUS = False

@@ -326,14 +326,15 @@ Module CommonMod
         Dim StrGblCnnString As String
 
         Try
-            ' Any exception in this block is swallowed and skips the remaining reads. For example,
-            ' a non-numeric DBEngineType leaves the database name empty, and the check below then
+            ' Any exception in this block is logged and skips the remaining reads. For example, a
+            ' non-numeric DBEngineType leaves the database name empty, and the check below then
             ' ends the application.
             intDBEngine = ConfigurationManager.AppSettings("DBEngineType")
             StrPubUserID = ClsAesCryptography.FunAES_Decrypt_Str(ConfigurationManager.AppSettings("UserId"))
             StrPubUserPWD = ClsAesCryptography.FunAES_Decrypt_Str(ConfigurationManager.AppSettings("Password"))
             StrPubUserDatabase = ClsAesCryptography.FunAES_Decrypt_Str(ConfigurationManager.AppSettings("Database"))
         Catch ex As Exception
+            ErrorLog(ex, "FunPubConnectDB", False)
         End Try
 
         ' Without a database name no connection can be tried, so the application is terminated.

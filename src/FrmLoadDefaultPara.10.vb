@@ -278,6 +278,7 @@ Partial Public Class FrmLoadDefaultPara
             ErrorLog(ex, "BtnTestUpload_Click", False)
         Finally
             FunPriblockUSB()
+            If Validatiomobj IsNot Nothing Then Validatiomobj.Dispose()
             Validatiomobj = Nothing
             BtnTestUpload.Visible = True
         End Try
@@ -394,7 +395,7 @@ Partial Public Class FrmLoadDefaultPara
                     dsRetValues.Tables.Add(DtLocOrdVal)
                     dsRetValues.Tables(2).TableName = "StpInsertDefaultParameter"
                 Else
-                    strErrMeaasge = "StpInsertDefaultParameter"
+                    strErrMeaasge += " StpInsertDefaultParameter"
                 End If
             End If
             DtLocOrdVal = Nothing
@@ -404,7 +405,7 @@ Partial Public Class FrmLoadDefaultPara
                     dsRetValues.Tables.Add(DtLocOrdVal)
                     dsRetValues.Tables(3).TableName = "StpInsertTestVolume"
                 Else
-                    strErrMeaasge = "StpInsertTestVolume"
+                    strErrMeaasge += " StpInsertTestVolume"
                 End If
             End If
             DtLocOrdVal = Nothing
@@ -663,8 +664,9 @@ Partial Public Class FrmLoadDefaultPara
             ' The name must be the full manifest resource name. An unknown name gives a Nothing
             ' stream, the StreamReader constructor throws, and "" is returned, so "" means either
             ' missing or empty.
-            Dim givenStream As System.IO.StreamReader = New System.IO.StreamReader(LocAssembly.GetManifestResourceStream(strScriptFileName))
-            StrEmbeddedSQL = givenStream.ReadToEnd()
+            Using givenStream As System.IO.StreamReader = New System.IO.StreamReader(LocAssembly.GetManifestResourceStream(strScriptFileName))
+                StrEmbeddedSQL = givenStream.ReadToEnd()
+            End Using
 
         Catch ex As Exception
             StrEmbeddedSQL = ""

@@ -47,6 +47,7 @@ Partial Public Class FrmLoadDefaultPara
             blnReturn = False
             ErrorLog(ex, "ExecuteEmbeddedScript", False)
         Finally
+            If SQLServerObj IsNot Nothing Then SQLServerObj.DisConnect()
             SQLServerObj = Nothing
             aReader = Nothing
             intProcessCount = 0

@@ -387,7 +387,9 @@ Partial Public Class FrmLoadDefaultPara
                             If objUSBSettings.SubCreateLogDirectory() Then
                                 objUSBSettings.FunPubWriteToComLogFile(DateTime.Now.ToString("dd-MM-yyyy hh:mm:ss tt") & " Administrator Blocked ->  USB: " & blnBlocked.ToString())
                             End If
+                            Return blnBlocked
                         Catch ex As Exception
+                            ErrorLog(ex, "FunPriblockUSB-ex", False)
                             Return False
                         Finally
                             Me.Cursor = Cursors.Default
@@ -395,7 +397,7 @@ Partial Public Class FrmLoadDefaultPara
                         End Try
                     End If
                 Catch ex1 As Exception
-                    ErrorLog(ex1, "FunPriUnblockUSB-ex1", False)
+                    ErrorLog(ex1, "FunPriblockUSB-ex1", False)
                     Return False
                 Finally
                     objUSBSettings = Nothing

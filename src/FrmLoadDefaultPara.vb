@@ -564,6 +564,7 @@ loopNext:
                         If ObjLocUSB.SubCreateLogDirectory = True Then
                             ObjLocUSB.FunPubWriteToComLogFile(Date.Now.ToString("dd-MM-yyyy hh:mm:ss tt") & " Administrator Unblocked ->  USB: " & BlnUSb.ToString)
                         End If
+                        Return BlnUSb
 
                     Catch ex As Exception
                         ErrorLog(ex, "FunPriUnblockUSB-ex1", False)

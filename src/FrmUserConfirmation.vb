@@ -35,6 +35,8 @@ Public Class FrmUserConfirmation
     End Sub
     Private Sub pnlBorder_Paint(ByVal sender As System.Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pnlBorder.Paint
         pnlBorder.BorderStyle = BorderStyle.FixedSingle
-        e.Graphics.DrawRectangle(New Pen(Color.Black, 2), pnlBorder.ClientRectangle)
+        Using BorderPen As New Pen(Color.Black, 2)
+            e.Graphics.DrawRectangle(BorderPen, pnlBorder.ClientRectangle)
+        End Using
     End Sub
 End Class

@@ -96,7 +96,7 @@ Public Class FrmInitializeTestParameters
                     Dim strTestName As String = ""
                     ' Get Test short name from file name
                     strTestName = fiCurrFile.Name.Replace("TestParam_", "")
-                    strTestName = strTestName.Replace(".ENC", "")
+                    strTestName = Replace(strTestName, ".ENC", "", Compare:=CompareMethod.Text)
                     ' A name that reduces to blank, such as "TestParam_.ENC", is skipped.
                     If strTestName.Trim() <> "" Then
                         Dim drCurrRow As DataRow = dtvTempTblStruc.NewRow()

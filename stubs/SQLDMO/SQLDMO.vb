@@ -36,6 +36,11 @@ Namespace SQLDMO
             Return New QueryResults(ObjTable)
         End Function
 
+        ''' <summary>Ends the login; the calls above each close their own connection.</summary>
+        Public Sub DisConnect()
+            StrPriConnection = ""
+        End Sub
+
         Public ReadOnly Property Databases As DatabaseList
             Get
                 Return New DatabaseList(StrPriConnection)
