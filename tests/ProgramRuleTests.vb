@@ -39,7 +39,7 @@ Public Class ProgramRuleTests
                                                                Next
                                                                Dim Check As SqlClient.SqlParameter() = {New SqlClient.SqlParameter("@TestCode", 0), New SqlClient.SqlParameter("@CurveCodeNew", 1),
                                                                    New SqlClient.SqlParameter("@RetCode", 0) With {.Direction = ParameterDirection.Output}}
-                                                               For Each Call_ As Integer In {1, 2}
+                                                               For Round As Integer = 1 To 2
                                                                    Results.Add(ClsDB_OFFLINE.FunPubExecuteStoredProc("StpCheckCalibCurveData", Check))
                                                                    Results.Add(ClsDB_OFFLINE.FunPubExecuteStoredProc(New DataSet(), "StpCheckCalibCurveData", "", Check))
                                                                Next
