@@ -360,13 +360,14 @@ Partial Public Class FrmLoadDefaultPara
                         dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("CalibFlag") = 0
 
                     Case "OnlineCalib"
-                        'When the curve code is 3 (constant), the online calib = false
                         dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("OnlineCalib") = 0
+                        If UCase(strLocXMLFieldValue) = "TRUE" Then
+                            dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("OnlineCalib") = 1
+                        End If
+                        'When the curve code is 3 (constant), the online calib = false
                         If dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("CurveCode") = CStr(3) Then
                             dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("OnlineCalib") = 0
 
-                        ElseIf UCase(strLocXMLFieldValue) = "TRUE" Then
-                            dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("OnlineCalib") = 1
                         End If
 
                     Case "CuvetteWash"
