@@ -104,10 +104,6 @@ Module CommonMod
         Chars_Small_z = 122
     End Enum
 
-    Public Enum ENUM_OS_VERSION
-        OS_VERSION_WIN7 = 4
-    End Enum
-
     Public Enum enumGender
         MALE = 0
         FEMALE = 1
@@ -420,9 +416,8 @@ Module CommonMod
     ''' <returns>an int value indicating the windows version</returns>
     ''' <remarks></remarks>
     Public Function ChkWindowsVER() As OSVersion
-        ' 0 is the fallback. An unrecognised Windows version or an exception is reported as
-        ' XP_sp2.
-        Dim OSType As Byte = 0
+        ' An unrecognised Windows version or an exception is reported as XP_sp2.
+        Dim OSType As OSVersion = OSVersion.XP_sp2
         Try
 
             'Windows XP SP2=0
@@ -433,23 +428,22 @@ Module CommonMod
             If OSVersionInfo.Name.Trim = "Windows 7" AndAlso _
                  OSVersionInfo.Edition.Trim = "Embedded" Then
                 ' Embedded is tested on Edition, while the XP branches test ServicePack. XP with
-                ' any other service pack also falls back to 0.
-                OSType = 4
+                ' any other service pack also falls back to XP_sp2.
+                OSType = OSVersion.Win7_Embedded
             ElseIf OSVersionInfo.Name.Trim = "Windows XP" AndAlso _
             OSVersionInfo.ServicePack.Trim = "Service Pack 2" Then
-                OSType = 0
+                OSType = OSVersion.XP_sp2
             ElseIf OSVersionInfo.Name.Trim = "Windows XP" AndAlso _
             OSVersionInfo.ServicePack.Trim = "Service Pack 3" Then
-                OSType = 1
+                OSType = OSVersion.XP_sp3
             ElseIf OSVersionInfo.Name.Trim = "Windows 7" AndAlso _
                  OSVersionInfo.Edition.Trim <> "Embedded" Then
-                OSType = 3
+                OSType = OSVersion.Win7
             End If
 
         Catch ex As Exception
             ErrorLog(ex, " ChkWindowsVER Error in Getting OS Version", False)
         End Try
-        ' The Byte is converted to OSVersion on return. Value 2 has no enum member.
         Return OSType
     End Function
 

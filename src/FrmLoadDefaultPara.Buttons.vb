@@ -39,7 +39,6 @@ Partial Public Class FrmLoadDefaultPara
 
     Private Sub BtnConsUpload_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim xmlDoc As New XmlDataDocument()
-        Dim IntCount As Long = 0
         Dim index As Short = 0
         Dim lnkIndex As Integer = 0
         Dim IntRowCount As Integer = 0
@@ -85,9 +84,7 @@ Partial Public Class FrmLoadDefaultPara
             ofdUploadCntrls.Multiselect = False
             ofdUploadCntrls.Filter = " xml Files (*.XML)|*.XML"
             ofdUploadCntrls.FileName = ""
-            IntCount = ofdUploadCntrls.ShowDialog()
-            ' ShowDialog returns a DialogResult, where 1 is OK and anything else cancels.
-            If IntCount = 1 Then
+            If ofdUploadCntrls.ShowDialog() = DialogResult.OK Then
                 txtConsFilePath.Text = ofdUploadCntrls.FileName.Trim
                 FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Consumable File Path:" + txtConsFilePath.Text)
                 txtConsFilePath.Visible = True
@@ -102,7 +99,7 @@ Partial Public Class FrmLoadDefaultPara
             tempExt = txtConsFilePath.Text.Substring(txtConsFilePath.Text.Trim.LastIndexOf("."), txtConsFilePath.Text.Trim.Length - txtConsFilePath.Text.Trim.LastIndexOf("."))
 
             If tempExt.ToUpper <> ".XML" Then
-                FunPriDisplayMessage("File Selected is Not Valid XML File.Please Select File With Extension .xml", 0)
+                FunPriDisplayMessage("File Selected is Not Valid XML File.Please Select File With Extension .xml", RMessageIcon.Information)
                 Exit Sub
             End If
 
@@ -121,16 +118,16 @@ Partial Public Class FrmLoadDefaultPara
                 Me.Cursor = System.Windows.Forms.Cursors.Default
                 Me.Refresh()
             Else
-                FunPriDisplayMessage("Invalid File Found.", 0)
+                FunPriDisplayMessage("Invalid File Found.", RMessageIcon.Information)
                 Exit Sub
             End If
 
         Catch ex As XmlException
             ErrorLog(ex, "BtnConsUpload_Click-XMLEx", False)
-            FunPriDisplayMessage("Selected File Corrupted.Consumable(s) Upload is Terminated.", 0)
+            FunPriDisplayMessage("Selected File Corrupted.Consumable(s) Upload is Terminated.", RMessageIcon.Information)
         Catch ex As Exception
             ErrorLog(ex, "BtnConsUpload_Click-ex", False)
-            FunPriDisplayMessage("Error in Uploading Consumable(s).", 0)
+            FunPriDisplayMessage("Error in Uploading Consumable(s).", RMessageIcon.Information)
         Finally
             Try
                 Me.Cursor = Cursors.WaitCursor
@@ -147,7 +144,6 @@ Partial Public Class FrmLoadDefaultPara
             xmlDoc = Nothing
             nodes = Nothing
             DBparam = Nothing
-            IntCount = Nothing
             index = Nothing
             IntRowCount = Nothing
             lnkIndex = Nothing
@@ -212,7 +208,7 @@ Partial Public Class FrmLoadDefaultPara
             ' A non-empty message from the child form's constructor stops the upload before the
             ' dialog opens. The hidden upload button is restored by the Finally.
             If Validatiomobj.ValidatiomMsg <> "" Then
-                FunPriDisplayMessage(Validatiomobj.ValidatiomMsg, 0)
+                FunPriDisplayMessage(Validatiomobj.ValidatiomMsg, RMessageIcon.Information)
                 Exit Sub
             End If
             BtnExit.Enabled = False
@@ -257,7 +253,7 @@ Partial Public Class FrmLoadDefaultPara
                     txtTestFolderPath.Visible = False
                     Exit Sub
                 End If
-                FunPriDisplayMessage("Test Parameters Upload Started.", 0)
+                FunPriDisplayMessage("Test Parameters Upload Started.", RMessageIcon.Information)
                 While (index <= StrTestDirArr.Length - 1)
                     StrcurrentProcessFilePath = txtTestFolderPath.Text + "\" + StrTestDirArr(index)
 
@@ -271,7 +267,7 @@ Partial Public Class FrmLoadDefaultPara
                     index = index + 1
 
                 End While
-                FunPriDisplayMessage("Test Parameters Upload Completed.", 0)
+                FunPriDisplayMessage("Test Parameters Upload Completed.", RMessageIcon.Information)
             End If
 
         Catch ex As Exception
@@ -324,12 +320,12 @@ Partial Public Class FrmLoadDefaultPara
                 Select Case IntPriDSPCode
                     ' Code 3 shows red on light green, and codes other than 1 to 3 keep the list's
                     ' default colours.
-                    Case 0
+                    Case RMessageIcon.Information
 
                     Case 1
                         LstPriItem.ForeColor = Color.Red
                         LstPriItem.BackColor = Color.LightYellow
-                    Case 2
+                    Case ERROR_MESSAGE
                         LstPriItem.ForeColor = Color.White
                         LstPriItem.BackColor = Color.Red
                     Case 3

@@ -62,7 +62,7 @@ Partial Public Class FrmLoadDefaultPara
         Try
             ' Empty text is not shown, so clearing the label raises no message.
             If (lblStatusMessage.Text <> "") Then
-                FunPriDisplayMessage(lblStatusMessage.Text, 0)
+                FunPriDisplayMessage(lblStatusMessage.Text, RMessageIcon.Information)
             End If
         Catch ex As Exception
             ErrorLog(ex, "lblStatusMessage_TextChanged", False)

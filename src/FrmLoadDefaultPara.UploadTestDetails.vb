@@ -819,7 +819,7 @@ Partial Public Class FrmLoadDefaultPara
                         Else
                             If DsDBStrcture.Tables("StpInsertDefaultParameter").Select("PARAMETER_NAME='@BitSplDiluent'").Length > 0 Then
                                 AbsMsg = Convert.ToString(DSLocXMLData.Tables("T").Rows(RowIndex)("TestName")) & ": Upload Test is Terminated." & "ENC File Not Compliant with Current MultiXL Version."
-                                FunPriDisplayMessage(AbsMsg, 0)
+                                FunPriDisplayMessage(AbsMsg, RMessageIcon.Information)
                                 FunPubOpenFileToWrite(StrLocTestParaLogFileName, AbsMsg)
                                 Return False
                             End If
@@ -831,7 +831,7 @@ Partial Public Class FrmLoadDefaultPara
                         Else
                             If DsDBStrcture.Tables("StpInsertDefaultParameter").Select("PARAMETER_NAME='@TestParaVerNo'").Length > 0 Then
                                 AbsMsg = Convert.ToString(DSLocXMLData.Tables("T").Rows(RowIndex)("TestName")) & ": Upload Test is Terminated." & "ENC File Not Compliant with Current MultiXL Version."
-                                FunPriDisplayMessage(AbsMsg, 0)
+                                FunPriDisplayMessage(AbsMsg, RMessageIcon.Information)
                                 FunPubOpenFileToWrite(StrLocTestParaLogFileName, AbsMsg)
                                 Return False
                             End If
@@ -843,7 +843,7 @@ Partial Public Class FrmLoadDefaultPara
                         BlnCheck = FunPriCheckUtilSTP()
                         If BlnCheck = False Then
                             AbsMsg = Convert.ToString(DSLocXMLData.Tables("T").Rows(RowIndex)("TestName")) & ": Upload Test is Terminated." & "ENC File Not Compliant."
-                            FunPriDisplayMessage(AbsMsg, 0)
+                            FunPriDisplayMessage(AbsMsg, RMessageIcon.Information)
                             FunPubOpenFileToWrite(StrLocTestParaLogFileName, AbsMsg)
                             Return False
                         End If

@@ -370,7 +370,7 @@ Partial Public Class FrmLoadDefaultPara
         Dim blnBlocked As Boolean
 
         Try
-            If bytPubOsVersion = 4 Then
+            If bytPubOsVersion = OSVersion.Win7_Embedded Then
                 objUSBSettings = New ClsUSBSettings(Application.StartupPath)
                 objUSBSettings.GetCurrentDeviceStatus()
                 Try

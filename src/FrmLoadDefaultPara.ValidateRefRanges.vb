@@ -42,15 +42,16 @@ Partial Public Class FrmLoadDefaultPara
                                 ' Val returns 0 for blank or non-numeric text, so those are
                                 ' rejected here; fractions such as 2.5 still pass.
                                 If Val(strVal) < 1 Or Val(strVal) > 6 Then
-                                    FunPriDisplayMessage(strCurrUpldTest & " : SampleTypeCode is Invalid", 0)
+                                    FunPriDisplayMessage(strCurrUpldTest & " : SampleTypeCode is Invalid", RMessageIcon.Information)
                                     FunPriFrmValidateXMLRefRanges = False
                                     Exit Function
                                 End If
                             Case "Gender"
-                                ' And binds tighter than Or, so only blank, 0 to 3, or 9 are
-                                ' accepted. Non-numeric text reads as 0 and passes.
-                                If strVal = "" Or (Val(strVal) < 0 Or Val(strVal) > 3) And Val(strVal) <> 9 Then
-                                    FunPriDisplayMessage(strCurrUpldTest & " : Gender is Invalid", 0)
+                                ' And binds tighter than Or, so blank is rejected and only MALE to
+                                ' TRANSGENDER (0 to 3) or ALL (9) are accepted. Non-numeric text reads
+                                ' as 0 and passes.
+                                If strVal = "" Or (Val(strVal) < enumGender.MALE Or Val(strVal) > enumGender.TRANSGENDER) And Val(strVal) <> enumGender.ALL Then
+                                    FunPriDisplayMessage(strCurrUpldTest & " : Gender is Invalid", RMessageIcon.Information)
                                     FunPriFrmValidateXMLRefRanges = False
                                     Exit Function
                                 End If
@@ -58,7 +59,7 @@ Partial Public Class FrmLoadDefaultPara
                             Case "MINRANGE"
                                 ' Only the upper limit is checked; negative values pass.
                                 If Val(strVal) > 99999.99999 Then
-                                    FunPriDisplayMessage(strCurrUpldTest & " : Min Range is more than Normal Limit", 0)
+                                    FunPriDisplayMessage(strCurrUpldTest & " : Min Range is more than Normal Limit", RMessageIcon.Information)
                                     FunPriFrmValidateXMLRefRanges = False
                                     Exit Function
                                 End If
@@ -71,7 +72,7 @@ Partial Public Class FrmLoadDefaultPara
                                     Exit Function
 
                                 ElseIf Val(strVal) > 99999.99999 Then
-                                    FunPriDisplayMessage(strCurrUpldTest & " : Max Range is more than Normal Limit", 0)
+                                    FunPriDisplayMessage(strCurrUpldTest & " : Max Range is more than Normal Limit", RMessageIcon.Information)
                                     FunPriFrmValidateXMLRefRanges = False
                                     Exit Function
                                 End If

@@ -62,7 +62,7 @@ Partial Public Class FrmLoadDefaultPara
                         ' TestName is the one name that rejects instead of repairing. It must be
                         ' non-empty, at most 5 characters, not "SI", and must pass FunPriStrValidUpload.
                         If strLocXMLFieldValue = "" Or strLocXMLFieldValue.Length > 5 Or strLocXMLFieldValue = "SI" Or Not FunPriStrValidUpload(strLocXMLFieldValue) Then
-                            FunPriDisplayMessage(strLocErrMsg & strLocFieldName, 0)
+                            FunPriDisplayMessage(strLocErrMsg & strLocFieldName, RMessageIcon.Information)
                             Return False
                         End If
                     Case "TestReportName"
@@ -77,7 +77,7 @@ Partial Public Class FrmLoadDefaultPara
                         ' 5 characters.
                         If (strLocXMLFieldValue = "" Or Not FunPriStrValidUpload(strLocXMLFieldValue)) Then
                             If Not FunPriStrValidUpload(dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("TestName")) Then
-                                FunPriDisplayMessage(strLocErrMsg & "TestName", 0)
+                                FunPriDisplayMessage(strLocErrMsg & "TestName", RMessageIcon.Information)
                                 Return False
                             Else
                                 strLocXMLFieldValue = dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("TestName").ToString()
@@ -102,7 +102,7 @@ Partial Public Class FrmLoadDefaultPara
 
                     Case "ReagentsUsed"
                         If IsNumeric(strLocXMLFieldValue) = False Then
-                            FunPriDisplayMessage(strLocErrMsg & strLocFieldName, 0)
+                            FunPriDisplayMessage(strLocErrMsg & strLocFieldName, RMessageIcon.Information)
                             Return False
 
 
@@ -116,7 +116,7 @@ Partial Public Class FrmLoadDefaultPara
                         ' Must lie between 1 and the number of reagent types configured for the
                         ' system.
                         If Not (BytLocTestRgtCnt >= 1 And BytLocTestRgtCnt <= ObjPubStructSysParameter.IntPubRgtTypes) Then
-                            FunPriDisplayMessage(strLocErrMsg & strLocFieldName, 0)
+                            FunPriDisplayMessage(strLocErrMsg & strLocFieldName, RMessageIcon.Information)
                             Return False
 
                         Else
@@ -182,10 +182,10 @@ Partial Public Class FrmLoadDefaultPara
                         ' listed in TblWavelengths, otherwise the whole upload is rejected rather
                         ' than defaulted.
                         If strLocXMLFieldValue = "0" Or Not IsNumeric(strLocXMLFieldValue) Then
-                            FunPriDisplayMessage(strLocErrMsg & strLocFieldName, 0)
+                            FunPriDisplayMessage(strLocErrMsg & strLocFieldName, RMessageIcon.Information)
                             Return False
                         ElseIf Val(ClsDB_OFFLINE.FunPubGetSingleField(" SELECT ISNULL(Wavelength,0) FROM TblWavelengths WHERE Wavelength = " & Val(strLocXMLFieldValue))) = 0 Then
-                            FunPriDisplayMessage(strLocErrMsg & strLocFieldName, 0)
+                            FunPriDisplayMessage(strLocErrMsg & strLocFieldName, RMessageIcon.Information)
                             Return False
 
                         End If
@@ -206,7 +206,7 @@ Partial Public Class FrmLoadDefaultPara
                         ' first.
                         If Val(strLocXMLFieldValue) <> 0 Then
                             If Val(ClsDB_OFFLINE.FunPubGetSingleField(" SELECT ISNULL(Wavelength,0) FROM dbo.TblWavelengths WHERE Wavelength =" & Val(strLocXMLFieldValue))) = 0 Then
-                                FunPriDisplayMessage(strLocErrMsg & strLocFieldName, 0)
+                                FunPriDisplayMessage(strLocErrMsg & strLocFieldName, RMessageIcon.Information)
                                 Return False
 
                             End If
@@ -216,14 +216,14 @@ Partial Public Class FrmLoadDefaultPara
                         ' Accepts only plain integer text. For example, "2" matches
                         ' Format(Val("2"), "#"), but "2.0" and "02" do not and are rejected.
                         If strLocXMLFieldValue <> Format(Val(strLocXMLFieldValue), "#") Then
-                            FunPriDisplayMessage(strLocErrMsg & strLocFieldName, 0)
+                            FunPriDisplayMessage(strLocErrMsg & strLocFieldName, RMessageIcon.Information)
                             Return False
                         Else
                             ' Text too large for a Byte, such as "300", throws here and is handled
                             ' by the Catch.
                             BytLocMethodCode = strLocXMLFieldValue
                             If BytLocMethodCode < 1 OrElse BytLocMethodCode > 4 Then
-                                FunPriDisplayMessage(strLocErrMsg & strLocFieldName, 0)
+                                FunPriDisplayMessage(strLocErrMsg & strLocFieldName, RMessageIcon.Information)
                                 Return False
                             Else
                                 dtXMLData.Tables(0).Rows(BytLocTestParaPosn)("MethodCode") = CStr(BytLocMethodCode)
@@ -393,7 +393,7 @@ Partial Public Class FrmLoadDefaultPara
             ' The calibration window (M2) must be non-zero and ordered, and applies to every
             ' method code.
             If IntCalibStartPoint = 0 Or IntCalibEndPoint = 0 Or IntCalibEndPoint < IntCalibStartPoint Then
-                FunPriDisplayMessage(strLocErrMsg & "Measurement Points", 0)
+                FunPriDisplayMessage(strLocErrMsg & "Measurement Points", RMessageIcon.Information)
                 Return False
 
             End If
@@ -401,7 +401,7 @@ Partial Public Class FrmLoadDefaultPara
             ' cycle. With a cycle of 10, an M2Start of 10 fails and 11 passes.
             If BytLocTestRgtCnt > 1 Then
                 If IntCalibStartPoint <= IntPriR2DispensingCycle Then
-                    FunPriDisplayMessage(strLocErrMsg & "ReagentsUsed", 0)
+                    FunPriDisplayMessage(strLocErrMsg & "ReagentsUsed", RMessageIcon.Information)
                     Return False
                 End If
             End If
@@ -419,23 +419,23 @@ Partial Public Class FrmLoadDefaultPara
                 ' strictly after M1 ends.
                 Case 2
                     If IntMeasureStartPoint = 0 Then
-                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", 0)
+                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", RMessageIcon.Information)
                         Return False
 
                     End If
                     If IntMeasureEndPoint = 0 Then
-                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", 0)
+                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", RMessageIcon.Information)
                         Return False
 
                     End If
                     If IntMeasureEndPoint < IntMeasureStartPoint Then
-                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", 0)
+                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", RMessageIcon.Information)
                         Return False
 
                     End If
 
                     If IntCalibStartPoint <= IntMeasureEndPoint Then
-                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", 0)
+                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", RMessageIcon.Information)
                         Return False
 
                     End If
@@ -445,7 +445,7 @@ Partial Public Class FrmLoadDefaultPara
                     ' Method 3 needs an M2 span of at least 3 cycles. For example, 20..23 passes
                     ' and 20..22 fails.
                     If IntCalibEndPoint - IntCalibStartPoint < 3 Then
-                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", 0)
+                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", RMessageIcon.Information)
                         Return False
 
                     End If
@@ -456,29 +456,29 @@ Partial Public Class FrmLoadDefaultPara
                 ' at least 3. For example, M1 5..8 with M2 12..15 passes, while M1 5..7 fails.
                 Case 4
                     If IntMeasureStartPoint = 0 Then
-                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", 0)
+                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", RMessageIcon.Information)
                         Return False
 
                     End If
                     If IntMeasureEndPoint = 0 Then
-                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", 0)
+                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", RMessageIcon.Information)
                         Return False
 
                     End If
 
                     If IntMeasureEndPoint <= IntMeasureStartPoint Then
-                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", 0)
+                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", RMessageIcon.Information)
                         Return False
 
                     End If
                     If IntCalibStartPoint <= IntMeasureEndPoint Then
-                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", 0)
+                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", RMessageIcon.Information)
                         Return False
 
                     End If
 
                     If IntCalibEndPoint - IntCalibStartPoint < 3 Or IntMeasureEndPoint - IntMeasureStartPoint < 3 Then
-                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", 0)
+                        FunPriDisplayMessage(strLocErrMsg & "MethodCode", RMessageIcon.Information)
                         Return False
 
                     End If
@@ -490,7 +490,7 @@ Partial Public Class FrmLoadDefaultPara
             ' Any conversion error, missing column or database failure during validation is logged
             ' and reported, and the function returns False.
             ErrorLog(ex, "Upload Test - FunPriFrmvalidateXML", False)
-            FunPriDisplayMessage("UPLOAD TEST IS TERMINATED ." & vbCrLf & "Test Parameters data is invalid.", 0)
+            FunPriDisplayMessage("UPLOAD TEST IS TERMINATED ." & vbCrLf & "Test Parameters data is invalid.", RMessageIcon.Information)
         Finally
             ByteLocRowCnt = Nothing
             BytLocTestParaPosn = Nothing

@@ -29,9 +29,9 @@ Partial Public Class FrmLoadDefaultPara
             LOC_STP_PARA(0) = New SqlClient.SqlParameter("@FirstTime", BolLocFirstTime)
             LOC_STP_PARA(1) = New SqlClient.SqlParameter("@InstrumentID", 0)
             LOC_STP_PARA(2) = New SqlClient.SqlParameter("@DistributorID", 0)
-            If ObjPubStructSysParameter.BytPubISEONOFF = 1 Then
+            If ObjPubStructSysParameter.BytPubISEONOFF = ISE_YES Then
                 LOC_STP_PARA(3) = New SqlClient.SqlParameter("@ISEYesNo", "I")
-            ElseIf ObjPubStructSysParameter.BytPubISEONOFF = 0 Then
+            ElseIf ObjPubStructSysParameter.BytPubISEONOFF = ISE_NO Then
                 LOC_STP_PARA(3) = New SqlClient.SqlParameter("@ISEYesNo", "XX")
             End If
             LOC_STP_PARA(4) = New SqlClient.SqlParameter("@IntLocUsrId", IntPubPersonCode)
@@ -547,7 +547,7 @@ loopNext:
         Dim ObjLocUSB As ClsUSBSettings
         Dim BlnLocIsAdmin As Boolean
         Try
-            If bytPubOsVersion = ENUM_OS_VERSION.OS_VERSION_WIN7 Then
+            If bytPubOsVersion = OSVersion.Win7_Embedded Then
                 ObjLocUSB = New ClsUSBSettings(Application.StartupPath)
                 Call ObjLocUSB.GetCurrentDeviceStatus()
                 If ObjLocUSB.USB_BLOCKED_STATUS = True Then
