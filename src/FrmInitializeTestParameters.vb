@@ -153,7 +153,6 @@ Public Class FrmInitializeTestParameters
     End Sub
     Private Sub CmdOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdOk.Click
         Dim strTestFiles As String = ""
-        Dim TestCount As Integer = 0
         Try
             ' Ticking every item by hand counts as All Tests. With an empty list, both counts are
             ' zero and this also applies.

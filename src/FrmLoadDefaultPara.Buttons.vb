@@ -2,8 +2,6 @@ Imports System.Xml
 Partial Public Class FrmLoadDefaultPara
     Inherits System.Windows.Forms.Form
 
-    Dim strInstrument As Short = 0
-    Dim IntPriDistributorID As Short = 0
     Dim IntPriInsertRecordInInit As Byte = 0
     Dim IntLocTestCode As Integer = 0
     Dim strCurrUpldTest As String = ""
@@ -39,23 +37,9 @@ Partial Public Class FrmLoadDefaultPara
 
     Private Sub BtnConsUpload_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim xmlDoc As New XmlDataDocument()
-        Dim index As Short = 0
-        Dim lnkIndex As Integer = 0
-        Dim IntRowCount As Integer = 0
-        Dim IntEvalid As Integer = 0
-        Dim StrAttribute As String = ""
-        Dim strCntrlName As String = ""
-        Dim strSubCntrlNo As String = ""
-        Dim StrValue As String = ""
-        Dim StrException As String = ""
-        Dim strLinkStatus As String = ""
         Dim strConsPath As String = ""
         Dim strXmlErr As String = ""
-        Dim dblUsage As Double = 0
-        Dim dblMaxUsage As Double = 0
-        Dim DBparam(11) As SqlClient.SqlParameter
         Dim tempExt As String = ""
-        Dim nodes As XmlNodeList
         Try
 
             ' ListView.Clear removes the columns as well as the items, so the grid is rebuilt
@@ -142,21 +126,7 @@ Partial Public Class FrmLoadDefaultPara
 
             'release variable
             xmlDoc = Nothing
-            nodes = Nothing
-            DBparam = Nothing
-            index = Nothing
-            IntRowCount = Nothing
-            lnkIndex = Nothing
-            IntEvalid = Nothing
-            StrAttribute = Nothing
-            strCntrlName = Nothing
-            strSubCntrlNo = Nothing
-            StrValue = Nothing
-            StrException = Nothing
-            strLinkStatus = Nothing
             strXmlErr = Nothing
-            dblUsage = Nothing
-            dblMaxUsage = Nothing
             ' This is re-enabled here because every early exit after the dialog leaves through
             ' this Finally.
             BtnExit.Enabled = True

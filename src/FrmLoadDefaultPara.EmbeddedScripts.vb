@@ -14,7 +14,6 @@ Partial Public Class FrmLoadDefaultPara
         Dim result As SQLDMO.QueryResults
         Dim SQLServerObj As SQLDMO.SQLServer
         Dim i As Integer
-        Dim aReader As StreamReader
         Try
             SQLServerObj = New SQLDMO.SQLServer
             Try
@@ -49,7 +48,6 @@ Partial Public Class FrmLoadDefaultPara
         Finally
             If SQLServerObj IsNot Nothing Then SQLServerObj.DisConnect()
             SQLServerObj = Nothing
-            aReader = Nothing
             intProcessCount = 0
         End Try
         Return blnReturn
@@ -74,8 +72,6 @@ Partial Public Class FrmLoadDefaultPara
     Private Function FunPriCheckUtilSTP(ByVal intNoOfParametersInSTP As Integer, ByVal StrAbsentParams As String) As Boolean
         Dim blnReturn As Boolean = False
         Dim strResult As String = ""
-        Dim Dbvalue As String = ""
-        Dim strAbsentParam As String = ""
         Dim intParamDifference As Integer = 0
         Dim StpScriptTobeExecuted As String = ""
         Try

@@ -18,8 +18,6 @@ Partial Public Class FrmLoadDefaultPara
         Dim IntLocCounter As Integer
         Dim IntLocCounter2 As Integer
         Dim IntLocCounter3 As Integer
-        Dim IntLocInputCnt As Integer
-        Dim ShtLocCounter As Short
         Dim StrLocXmlValue As String
         Dim StrLocXmlColName As String
         Dim IntLocRangeCodeTemp As Integer
@@ -73,13 +71,11 @@ Partial Public Class FrmLoadDefaultPara
 
         StrLoclogfileforupdatedvalue = ""
         StrLocXmlColName = ""
-        IntLocInputCnt = 0
         LstrLocUpdate = ""
         DSLocWorkingDataSetCheck = Nothing
 
         Try
             blnlocUpdateflagParameter = False
-            ShtLocCounter = 0
             ' ReDim to 12 gives 13 slots, indexes 0 to 12, one for each stored procedure
             ' parameter. The array is rebuilt before every call.
             ReDim SPRParaArray(12)

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Data.SqlClient
-Imports ConsumableManagement.ClsGenGeneral
 Imports ConsumableManagement.ClsAesCryptography
 Partial Public Class FrmLoadDefaultPara
     Inherits System.Windows.Forms.Form
@@ -14,7 +13,6 @@ Partial Public Class FrmLoadDefaultPara
     ''' 
     Private Sub TestParaUpLoad(ByVal TestEncFileName As String)
 
-        Dim IntTestCode As Long = 0
         Dim strErrMsg As String = ""
 
         Try
@@ -43,20 +41,15 @@ Partial Public Class FrmLoadDefaultPara
     Private Function FunPriValidXml(ByVal strPathToData As String, Optional ByRef DSLocDn As DataSet = Nothing) As Boolean
 
         Dim ObjLocDataSet As DataSet = Nothing
-        Dim intColError As Byte = 0
-        Dim intTmpStrInd As Byte = 0
         Dim IntFinRetStr As Byte
 
         Dim blnIsENCFile As Boolean = False
 
         'Variable Decarations for this function
 
-        Dim shtLocNewConsumableCode As Short
         Dim blnIsTestCodeSpecified As Boolean
         Dim shtLocTestCodeSpecified As Short
         Dim strErrMsg As String = ""
-        Dim strFileName As String = ""
-        Dim strLocColError As String
         Dim intReagentCode As Short
         Dim IntPriProdCodeINIT As Short
         Dim strTestExistss As String
@@ -64,22 +57,16 @@ Partial Public Class FrmLoadDefaultPara
 
         Dim strConsCodeExists As String
 
-        strLocColError = ""
-
-        shtLocNewConsumableCode = 0
         intReagentCode = 0
         blnIsTestCodeSpecified = False
         shtLocTestCodeSpecified = 0
 
-        Dim strXMLString As String
         Dim strTestNameUploaded As String
         Dim strTestCodeSpecified As String
-        Dim TestExists As String
 
         Dim strValidXml As String = ""
         Dim ReturnFailureVal As Boolean
         Dim ExistReagentCode As String
-        Dim UseScallingFactor As Boolean
         Dim strFileNameENC As String = ""
 
         Try
@@ -345,11 +332,8 @@ Partial Public Class FrmLoadDefaultPara
         Finally
             strCurrUpldTest = ""
             ObjLocDataSet = Nothing
-            intColError = Nothing
-            intTmpStrInd = Nothing
             IntFinRetStr = Nothing
 
-            strXMLString = Nothing
         End Try
 
         Return ReturnFailureVal

@@ -23,22 +23,17 @@ Partial Public Class FrmLoadDefaultPara
             Dim BlnLocIsRecordPresentInInit As Boolean
 
             Dim StrLocLogFileName As String
-            Dim StrLocSQLString As String
 
 
             Dim DSLocTestVolume As DataSet
             Dim DSLocTestVolumeInit As DataSet
             Dim IntLocPara As Integer
-            Dim IntLocRows As Integer
             Dim IntLocSampCount As Integer
 
             Dim StrLocSampCode As String
             Dim StrLocParaName As String
 
             Dim StrLocSQLStringInit As String
-
-
-            Dim IntLocFunctionsPerforms As Integer
 
             Dim StrLocSampVolNormal As Double
             Dim StrLocSampVolIncre As Double
@@ -72,7 +67,6 @@ Partial Public Class FrmLoadDefaultPara
             DSLocTestVolume = Nothing
             DSLocTestVolumeInit = Nothing
             IntLocPara = 0
-            IntLocRows = 0
             StrLocSampTypCode = ""
             StrLocParaName = ""
 
@@ -102,13 +96,10 @@ Partial Public Class FrmLoadDefaultPara
             ByteLocDilForCalib = Nothing
             StrLocLogFileName = ""
 
-            StrLocSQLString = ""
             StrLocSQLStringInit = ""
             IntLocSampCount = 0
             StrLocUpdateSQLString = ""
             StrLocInsertSQLString = ""
-
-            IntLocFunctionsPerforms = 0
 
             BlnLocIsRecordPresent = False
             BlnLocIsRecordPresentInInit = False

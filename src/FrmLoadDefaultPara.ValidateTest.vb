@@ -29,7 +29,6 @@ Partial Public Class FrmLoadDefaultPara
         Dim strLocXMLFieldValue As String = ""
         Dim strLocErrMsg As String = " UPLOAD TEST Invalid data /data missing for field"
         Dim strLocFieldName As String = ""
-        Dim BytLocRerunNameCnt As Integer
 
         Dim IntMeasureEndPoint As Integer
         Dim IntMeasureStartPoint As Integer
@@ -502,7 +501,6 @@ Partial Public Class FrmLoadDefaultPara
             IntCalibStartPoint = Nothing
             IntCalibEndPoint = Nothing
             BytLocMethodCode = Nothing
-            BytLocRerunNameCnt = Nothing
             BytLocCurveCode = Nothing
 
         End Try

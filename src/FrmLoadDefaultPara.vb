@@ -19,7 +19,6 @@ Partial Public Class FrmLoadDefaultPara
     ''' </summary>
     Private Function FunPubInitTests(ByVal BolLocFirstTime As Boolean, ByVal StrLocTestCodes As String) As Boolean
 
-        Const PROCEDURE_NAME As String = "FunPubInitTests"
         Dim LOC_STP_PARA(7) As SqlClient.SqlParameter
         Dim BLNValue As Boolean = False
 
@@ -132,11 +131,8 @@ Partial Public Class FrmLoadDefaultPara
         Dim LocdblSDVal As Double
         Dim LocdbCVal As Double
 
-        Dim LngLocID As Long
         Dim ShtErr As Short
-        Dim xmlnode As System.Xml.XmlNodeList
         Dim LocnodeRead As System.Xml.XmlNodeReader = New System.Xml.XmlNodeReader(xmldoc)
-        Dim StrLocTmpVal As String
         Dim StrLocLotNo As String
         Dim StrLocConsName As String
         Dim StrLocExpDt As String
@@ -145,7 +141,6 @@ Partial Public Class FrmLoadDefaultPara
         Dim StrLocSIUnit As String
         Dim StrLocConsType As String
         Dim StrLocTestName As String
-        Dim StrLocXMLFileRootNodeName As String
         Dim StrLocMFG As String
         Dim StrLocTestCodes As String
         Dim StrLocConvValue As String
@@ -170,13 +165,10 @@ Partial Public Class FrmLoadDefaultPara
             StrLocSIUnit = ""
 
             StrLocConvValue = ""
-            StrLocTmpVal = ""
 
-            StrLocXMLFileRootNodeName = ""
             StrLocTestCodes = ""
 
             ShtErr = 0
-            LngLocID = 0
             LocdblSDVal = 0
             LocdbCVal = 0
 
@@ -185,7 +177,6 @@ Partial Public Class FrmLoadDefaultPara
 
             StrLocConsTypeCode = ""
 
-            StrLocXMLFileRootNodeName = xmldoc.GetElementsByTagName("*").Item(0).Name
             DsLocal.ReadXml(LocnodeRead)
             If DsLocal.Tables(0).Columns.Count = 14 Then
                 For Each Column As DataColumn In DsLocal.Tables(0).Columns
@@ -488,9 +479,7 @@ loopNext:
 
         Finally
             xmldoc = Nothing
-            xmlnode = Nothing
             LOC_STP_PARA = Nothing
-            LngLocID = 0
             ShtErr = 0
 
             IntLocTestCode = 0
@@ -502,7 +491,6 @@ loopNext:
             StrLocExpDt = Nothing
 
             StrLocConvValue = Nothing
-            StrLocXMLFileRootNodeName = Nothing
 
             LocdbCVal = 0
             LocdblSDVal = 0
