@@ -15,7 +15,7 @@ Public Class ClsDatabaseAccess
     ''' Seconds applied to commands that set CommandTimeout. For example, 200 allows a query a
     ''' little over three minutes.
     ''' </summary>
-    Private PriIntDbCommandTimeOut As Short = 200
+    Private PriIntDbCommandTimeOut As Short = PriConstResetCmdTimeOut
     ''' <summary>
     ''' Shared by all instances and compared with 3 before a new instance is built.
     ''' </summary>
@@ -39,7 +39,7 @@ Public Class ClsDatabaseAccess
     WriteOnly Property FunPubSetCmdTimeOutDefault() As Boolean
         Set(ByVal value As Boolean)
             If value Then
-                PriIntDbCommandTimeOut = 200
+                PriIntDbCommandTimeOut = PriConstResetCmdTimeOut
             End If
         End Set
     End Property

@@ -72,8 +72,8 @@ Public Class FrmInitializeTestParameters
             ''Folder Info object for selected folder
             Dim objDirInfo As New IO.DirectoryInfo(strFolderPath)
             If objDirInfo.Exists = False Then
-                ' The caller reads ValidatiomMsg to learn why no list was shown.
-                strValidatiomMsg = "Invalid Directory Selection."
+                ' The caller reads ValidationMsg to learn why no list was shown.
+                strValidationMsg = "Invalid Directory Selection."
                 Me.Close()
                 Exit Sub
             End If
@@ -81,7 +81,7 @@ Public Class FrmInitializeTestParameters
             'Read only *.ENC file from the selected folder
             filesInfo = objDirInfo.GetFiles("*.ENC")
             If filesInfo.Length = 0 Then
-                strValidatiomMsg = "ENC File(s) not found."
+                strValidationMsg = "ENC File(s) not found."
                 Me.Close()
             End If
             Dim dtsTestFiles As DataSet = New DataSet
@@ -239,13 +239,13 @@ Public Class FrmInitializeTestParameters
     ''' Information message
     ''' </summary>
     ''' <remarks></remarks>
-    Private strValidatiomMsg As String = ""
-    Public Property ValidatiomMsg() As String
+    Private strValidationMsg As String = ""
+    Public Property ValidationMsg() As String
         Get
-            Return strValidatiomMsg
+            Return strValidationMsg
         End Get
         Set(ByVal value As String)
-            strValidatiomMsg = value
+            strValidationMsg = value
         End Set
     End Property
 End Class

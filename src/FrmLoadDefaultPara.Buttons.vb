@@ -136,8 +136,8 @@ Partial Public Class FrmLoadDefaultPara
 
 
     Private Sub BtnTestUpload_Click(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim Validatiomobj As FrmInitializeTestParameters
-        Dim ValidatiomMsg As String = ""
+        Dim FrmInitTestPara As FrmInitializeTestParameters
+        Dim StrSelectedFiles As String = ""
         Dim IntPXPt, IntPYPt As Integer
         Dim index As Short
         Dim StrTestDirArr() As String
@@ -168,29 +168,29 @@ Partial Public Class FrmLoadDefaultPara
             IntPXPt = Me.Location.X
             IntPYPt = Me.Location.Y
 
-            Validatiomobj = New FrmInitializeTestParameters(txtTestFolderPath.Text)
-            Validatiomobj.Location = New Point(IntPXPt + 70, IntPYPt + 115)
-            Validatiomobj.BackColor = Me.BackColor
+            FrmInitTestPara = New FrmInitializeTestParameters(txtTestFolderPath.Text)
+            FrmInitTestPara.Location = New Point(IntPXPt + 70, IntPYPt + 115)
+            FrmInitTestPara.BackColor = Me.BackColor
             ' sender is read late-bound, so the child form takes the clicked button's caption.
-            Validatiomobj.Text = sender.text
-            Validatiomobj.Owner = Me
+            FrmInitTestPara.Text = sender.text
+            FrmInitTestPara.Owner = Me
             BtnTestUpload.Visible = False
             ' A non-empty message from the child form's constructor stops the upload before the
             ' dialog opens. The hidden upload button is restored by the Finally.
-            If Validatiomobj.ValidatiomMsg <> "" Then
-                FunPriDisplayMessage(Validatiomobj.ValidatiomMsg, RMessageIcon.Information)
+            If FrmInitTestPara.ValidationMsg <> "" Then
+                FunPriDisplayMessage(FrmInitTestPara.ValidationMsg, RMessageIcon.Information)
                 Exit Sub
             End If
             BtnExit.Enabled = False
-            Validatiomobj.ShowDialog()
+            FrmInitTestPara.ShowDialog()
             BtnExit.Enabled = True
             ' After the dialog, Tag carries the file list. Convert.ToString turns a missing Tag
             ' into "", which is treated as nothing to upload.
-            ValidatiomMsg = Convert.ToString(Validatiomobj.Tag)
+            StrSelectedFiles = Convert.ToString(FrmInitTestPara.Tag)
 
             'child obj close
-            If ValidatiomMsg <> "" Then
-                Validatiomobj.Close()
+            If StrSelectedFiles <> "" Then
+                FrmInitTestPara.Close()
             Else
                 txtTestFolderPath.Visible = False
                 lblTestFolderPathHd.Visible = False
@@ -202,7 +202,7 @@ Partial Public Class FrmLoadDefaultPara
             StrTestDirArr = Nothing
             ' Names may be separated by "," or "|", e.g. "a.xml,b.xml|c.xml" yields three files,
             ' each joined to the chosen folder.
-            StrTestDirArr = ValidatiomMsg.Split(","c, "|"c)
+            StrTestDirArr = StrSelectedFiles.Split(","c, "|"c)
 
             index = 0
             If StrTestDirArr.Length > 0 Then
@@ -244,8 +244,8 @@ Partial Public Class FrmLoadDefaultPara
             ErrorLog(ex, "BtnTestUpload_Click", False)
         Finally
             FunPriblockUSB()
-            If Validatiomobj IsNot Nothing Then Validatiomobj.Dispose()
-            Validatiomobj = Nothing
+            If FrmInitTestPara IsNot Nothing Then FrmInitTestPara.Dispose()
+            FrmInitTestPara = Nothing
             BtnTestUpload.Visible = True
         End Try
 

@@ -75,7 +75,7 @@ Partial Public Class FrmLoadDefaultPara
         Dim intParamDifference As Integer = 0
         Dim StpScriptTobeExecuted As String = ""
         Try
-            If (ObjPubStructSysParameter.IntPubInstrumentId = 8) Then
+            If (ObjPubStructSysParameter.IntPubInstrumentId = EnuInstrumentId.XL180) Then
                 ' The parameter difference picks the script variant. For example, 51 parameters
                 ' gives 53 - 51 = 2, so the _2_180 script runs. A negative difference or one above
                 ' 3 falls back to the _0_180 script.
@@ -133,7 +133,7 @@ Partial Public Class FrmLoadDefaultPara
                 FunPubOpenFileToWrite(StrLocTestParaLogFileName, "FunPriCheckUtilSTP:stp-StpInsertDefaultParameterUtil successfully created in the database.")
             End If
         Catch ex As Exception
-            ErrorLog(ex, " SubPriCheckUtilSTP", False)
+            ErrorLog(ex, " FunPriCheckUtilSTP", False)
         End Try
         Return blnReturn
     End Function
@@ -171,7 +171,7 @@ Partial Public Class FrmLoadDefaultPara
                 FunPubOpenFileToWrite(StrLocTestParaLogFileName, "FunPriCheckUtilSTP:stp-StpInsertDefaultParameterUtil successfully created in the database.")
             End If
         Catch ex As Exception
-            ErrorLog(ex, " SubPriCheckUtilSTP", False)
+            ErrorLog(ex, " FunPriCheckUtilSTP", False)
         End Try
         Return blnReturn
     End Function

@@ -24,7 +24,7 @@ Partial Public Class FrmLoadDefaultPara
             Dim StrLocTstRptName As String
             Dim StrLocTstHstName As String
             Dim BlnLocTest As Boolean = False
-            Dim BlnLocRgt As Boolean = False
+            Dim BlnLocTestInit As Boolean = False
             Dim DsLocTestData As DataSet = Nothing
             Dim DsLocTestInitData As DataSet = Nothing
             Dim RowIndex As Integer = 0
@@ -65,7 +65,7 @@ Partial Public Class FrmLoadDefaultPara
             Dim BlnLocOnlineCalib As Boolean
             Dim BlnLocCuvetteWash As Boolean
             Dim IntLocNoOfTestsLowVol As Int16 = Nothing
-            Dim BlnLocNoSplDiluent As Boolean
+            Dim BlnLocSplDiluent As Boolean
             Dim SqlParam() As SqlClient.SqlParameter
             Dim StrLocUnitCodes As String
             Dim StrLocUnitNames As String
@@ -74,14 +74,14 @@ Partial Public Class FrmLoadDefaultPara
             Dim BlnLocOverwrite As Boolean
             Dim SqlParamTblTest() As SqlClient.SqlParameter
             Dim StrLocInsertValues As String
-            Dim AbsMsg As Object, CheckMsg As String
+            Dim AbsMsg, CheckMsg As String
             Dim BlnCheck As Boolean
             Dim SqlParamCheck As SqlClient.SqlParameter()
             Dim StrLocTestParaVerNo As String = ""
 
             BlnLocOverwrite = False
             BlnLocTest = False
-            BlnLocRgt = False
+            BlnLocTestInit = False
             DsLocTestData = Nothing
             DsLocTestInitData = Nothing
             RowIndex = 0
@@ -98,7 +98,7 @@ Partial Public Class FrmLoadDefaultPara
             BlnLocOnlineCalib = False
             BlnLocCuvetteWash = False
             IntLocNoOfTestsLowVol = Nothing
-            BlnLocNoSplDiluent = False
+            BlnLocSplDiluent = False
             StrLocTestParaVerNo = ""
             FunPriUploadTestDetails = False
 
@@ -107,7 +107,7 @@ Partial Public Class FrmLoadDefaultPara
                 'to check for all the rows
                 For RowIndex = 0 To DSLocXMLData.Tables("T").Rows.Count - 1
                     BlnLocTest = False
-                    BlnLocRgt = False
+                    BlnLocTestInit = False
                     StrLocTestdts = DSLocXMLData.Tables("T").Rows(RowIndex).Item("TestName")
                     IntLocReagentCode = Val(DSLocXMLData.Tables("T").Rows(RowIndex).Item("ReagentCode"))
 
@@ -125,9 +125,9 @@ Partial Public Class FrmLoadDefaultPara
                     ClsDB_OFFLINE.FunPubGetDataSet(DsLocTestInitData, "Select A.*, B.UnitName from TblTestInit A Left outer Join TblUnits B on A.UnitCode = B.UnitCode WHERE A.TestValid = 1 And A.TestName= '" & StrLocTestdts.Replace("'", "''") & "' And ReagentCode=" & IntLocReagentCode & "", "")
 
                     If DsLocTestInitData.Tables(0).Rows.Count > 0 Then
-                        BlnLocRgt = True
+                        BlnLocTestInit = True
                     End If
-                    If BlnLocRgt = True And BlnLocTest = False Then
+                    If BlnLocTestInit = True And BlnLocTest = False Then
                         If MsgBox(StrLocTestdts & " Test is Deleted. Do you want to activate and Upload?", MsgBoxStyle.Critical Or MsgBoxStyle.DefaultButton2 Or MsgBoxStyle.YesNo) = MsgBoxResult.No Then
                             Return False
                         End If
@@ -555,17 +555,17 @@ Partial Public Class FrmLoadDefaultPara
                                         IntLocNoOfTestsLowVol = DsLocTestData.Tables(0).Rows(0).Item("NoOfTestsLowVol").ToString.Trim
                                     End If
                                 Case "SplDiluent"
-                                    BlnLocNoSplDiluent = False
+                                    BlnLocSplDiluent = False
                                     If StrLocInsertValues = 1 Then
-                                        BlnLocNoSplDiluent = True
+                                        BlnLocSplDiluent = True
                                     End If
                                     If DsLocTestData.Tables(0).Columns.Contains(StrLocTestParaCheck) = True Then
-                                        If BlnLocNoSplDiluent.ToString.ToUpper <> DsLocTestData.Tables(0).Rows(0).Item("SplDiluent").ToString.Trim.ToUpper And IntPubOverwriteWeakParam = 1 Then
-                                            BlnLocNoSplDiluent = Not (Val(StrLocInsertValues) = 0)
+                                        If BlnLocSplDiluent.ToString.ToUpper <> DsLocTestData.Tables(0).Rows(0).Item("SplDiluent").ToString.Trim.ToUpper And IntPubOverwriteWeakParam = 1 Then
+                                            BlnLocSplDiluent = Not (Val(StrLocInsertValues) = 0)
                                             ModInterfacing.FunPubOpenFileToWrite(StrLocTestParaLogFileName, "Parameter -- " & StrLocTestParaCheck & " | " & DsLocTestData.Tables(0).Rows(0).Item("SplDiluent").ToString & " | " & StrLocInsertValues)
                                             BlnLocOverwrite = True
                                         Else
-                                            BlnLocNoSplDiluent = DsLocTestData.Tables(0).Rows(0).Item("SplDiluent").ToString.Trim
+                                            BlnLocSplDiluent = DsLocTestData.Tables(0).Rows(0).Item("SplDiluent").ToString.Trim
                                         End If
                                     End If
                                 Case "TestParaVerNo"
@@ -644,7 +644,7 @@ Partial Public Class FrmLoadDefaultPara
                             SqlParamTblTest(46) = New SqlClient.SqlParameter("@BitOnlineCalib", BlnLocOnlineCalib)
                             SqlParamTblTest(47) = New SqlClient.SqlParameter("@BitCuvWashReq", BlnLocCuvetteWash)
                             SqlParamTblTest(48) = New SqlClient.SqlParameter("@IntLocNoOfTests", IntLocNoOfTestsLowVol)
-                            SqlParamTblTest(49) = New SqlClient.SqlParameter("@BitSplDiluent", BlnLocNoSplDiluent)
+                            SqlParamTblTest(49) = New SqlClient.SqlParameter("@BitSplDiluent", BlnLocSplDiluent)
                             SqlParamTblTest(50) = New SqlClient.SqlParameter("@TestParaVerNo", StrLocTestParaVerNo)
                             'updating the test details in all the tests present in the database
                             SqlParamCheck = FunPriReturnCurrentParam("StpInsertTestDetails", SqlParamTblTest)
@@ -719,7 +719,7 @@ Partial Public Class FrmLoadDefaultPara
                                 SqlParamTblTest(41) = New SqlClient.SqlParameter("@CuvetteWash", BlnLocCuvetteWash)
                                 SqlParamTblTest(42) = New SqlClient.SqlParameter("@TestParaVerNo", StrLocTestParaVerNo)
                                 SqlParamTblTest(43) = New SqlClient.SqlParameter("@NoOfTestsLowVol", IntLocNoOfTestsLowVol)
-                                SqlParamTblTest(44) = New SqlClient.SqlParameter("@SplDiluent", BlnLocNoSplDiluent)
+                                SqlParamTblTest(44) = New SqlClient.SqlParameter("@SplDiluent", BlnLocSplDiluent)
                                 SqlParamTblTest(45) = New SqlClient.SqlParameter("@WhereTestName", DsLocTestData.Tables(0).Rows(0).Item("TestName").ToString)
                                 SqlParamTblTest(46) = New SqlClient.SqlParameter("@WhereReagentCode", DSLocXMLData.Tables(0).Rows(RowIndex).Item("ReagentCode").ToString)
                                 CheckMsg = ""

@@ -65,7 +65,7 @@ Partial Public Class FrmLoadDefaultPara
         Dim strTestCodeSpecified As String
 
         Dim strValidXml As String = ""
-        Dim ReturnFailureVal As Boolean
+        Dim BlnLocReturnVal As Boolean
         Dim ExistReagentCode As String
         Dim strFileNameENC As String = ""
 
@@ -314,11 +314,11 @@ Partial Public Class FrmLoadDefaultPara
                 'write into log file
                 Dim strLogMsg As String = "Test Parameter Uploaded" & " -- " & strTestNameInup
                 FunPubOpenFileToWrite(StrLocTestParaLogFileName, strLogMsg)
-                ReturnFailureVal = True
+                BlnLocReturnVal = True
             Else
                 'DataBase Error.
                 ClsDB_OFFLINE.RollbackTransaction()
-                ReturnFailureVal = False
+                BlnLocReturnVal = False
                 Dim strLogMsg As String = "Upload Test operation ROLLED BACK for TEST" & " -- " & strTestNameInup
                 FunPubOpenFileToWrite(StrLocTestParaLogFileName, strLogMsg)
 
@@ -327,7 +327,7 @@ Partial Public Class FrmLoadDefaultPara
 
 
         Catch ex As Exception
-            ReturnFailureVal = False
+            BlnLocReturnVal = False
             ErrorLog(ex, "Upload Test - FunPriValidXml", False)
         Finally
             strCurrUpldTest = ""
@@ -336,7 +336,7 @@ Partial Public Class FrmLoadDefaultPara
 
         End Try
 
-        Return ReturnFailureVal
+        Return BlnLocReturnVal
 
     End Function
 
