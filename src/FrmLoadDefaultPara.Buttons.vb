@@ -364,7 +364,6 @@ Partial Public Class FrmLoadDefaultPara
                     strErrMeaasge += " StpInsertDefaultParameter"
                 End If
             End If
-            DtLocOrdVal = Nothing
             DtLocOrdVal = New DataTable
             If ClsDB_OFFLINE.FunPubGetDataTable(DtLocOrdVal, "select ORDINAL_POSITION,PARAMETER_NAME from information_schema.parameters where specific_name='StpInsertTestVolume'", True) Then
                 If DtLocOrdVal.Rows.Count > 0 Then
@@ -374,7 +373,6 @@ Partial Public Class FrmLoadDefaultPara
                     strErrMeaasge += " StpInsertTestVolume"
                 End If
             End If
-            DtLocOrdVal = Nothing
             DtLocOrdVal = New DataTable
             If ClsDB_OFFLINE.FunPubGetDataTable(DtLocOrdVal, "select ORDINAL_POSITION,COLUMN_NAME from information_schema.columns where table_name='TblTestVolumesInit'", True) Then
                 If DtLocOrdVal.Rows.Count > 0 Then

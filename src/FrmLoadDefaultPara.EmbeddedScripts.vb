@@ -22,7 +22,6 @@ Partial Public Class FrmLoadDefaultPara
                 SQLServerObj.LoginSecure = True
                 SQLServerObj.Connect(StrPubServerName, StrPubUserID, StrPubUserPWD)
             Catch ex As Exception
-                SQLServerObj = Nothing
                 SQLServerObj = New SQLDMO.SQLServer
                 SQLServerObj.Connect(StrPubServerName, StrPubUserID, StrPubUserPWD)
             End Try

@@ -103,7 +103,6 @@ Partial Public Class FrmLoadDefaultPara
                     Continue For
                 End If
                 'to avoiding the rangecode which is not in client side.
-                DSLocWorkingDataSet = Nothing
                 DSLocWorkingDataSet = New DataSet
                 ' Same filter for range codes missing from TblReferenceRangeTypes.
                 ClsDB_OFFLINE.FunPubGetDataSet(DSLocWorkingDataSet, "Select Count(*) from TblReferenceRangeTypes where RangeCode = " & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("RangeCode").ToString().Trim()), "")
@@ -118,7 +117,6 @@ Partial Public Class FrmLoadDefaultPara
                         Continue For
                 End Select
 
-                DSLocWorkingDataSet = Nothing
                 DSLocWorkingDataSet = New DataSet
                 ' Lookup by the full key TestCode, Gender, SampleTypeCode and RangeCode. Only the
                 ' first matching row is compared in the column loop.
@@ -127,7 +125,6 @@ Partial Public Class FrmLoadDefaultPara
                     BlnLocUpdateFlag = True
                 End If
 
-                DSLocWorkingDataSetInit = Nothing
                 DSLocWorkingDataSetInit = New DataSet
                 ClsDB_OFFLINE.FunPubGetDataSet(DSLocWorkingDataSetInit, "select * from  TblTestReferenceRangesInit where Testcode =" & IntLocTestCode & " and Gender = " & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("gender").ToString().Trim()) & "  and SampleTypeCode = " & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("sampletypecode").ToString().Trim) & " AND RangeCode = " & Val(DSLocXMLData.Tables("TR").Rows(IntLocCounter).Item("RangeCode").ToString().Trim), "")
                 If DSLocWorkingDataSetInit.Tables(0).Rows.Count > 0 Then
@@ -365,7 +362,6 @@ Partial Public Class FrmLoadDefaultPara
             Next
 
             ' Again for inserting remaning record of TblTestReferenceRanges  for gender = 9
-            DSLocWorkingDataSet = Nothing
             DSLocWorkingDataSet = New DataSet
             ' Second pass over every Gender 9 row of this test in TblTestReferenceRanges,
             ' including rows that existed before this import. Each one is copied as Gender 0 and
@@ -377,7 +373,6 @@ Partial Public Class FrmLoadDefaultPara
             For IntLocCounter3 = 0 To DSLocWorkingDataSet.Tables(0).Rows.Count - 1
                 ' first cheking 0 and then 1 in gender.
                 For IntLocGenderTemp = 0 To 1
-                    DSLocWorkingDataSetCheck = Nothing
                     DSLocWorkingDataSetCheck = New DataSet
                     ClsDB_OFFLINE.FunPubGetDataSet(DSLocWorkingDataSetCheck, "Select Count(*) from TblTestReferenceRanges Where TestCode = " & IntLocTestCode & " and Gender = " & IntLocGenderTemp & " and RangeCode = " & Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("RangeCode").ToString()) & " and SampleTypeCode = " & Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("SampleTypeCode").ToString()), "")
                     If DSLocWorkingDataSetCheck.Tables(0).Rows(0).Item(0) = 0 Then
@@ -411,7 +406,6 @@ Partial Public Class FrmLoadDefaultPara
             Next
 
             '' in tbltestreferencerangesinit for gender = 9 if 0, 1 not exist then insert into tbltestreferencerangesinit
-            DSLocWorkingDataSet = Nothing
             DSLocWorkingDataSet = New DataSet
             ' Same expansion for TblTestReferenceRangesInit, done with plain SQL instead of the
             ' stored procedure. It runs whatever the value of IntPriInsertRecordInInit.
@@ -419,7 +413,6 @@ Partial Public Class FrmLoadDefaultPara
             For IntLocCounter3 = 0 To DSLocWorkingDataSet.Tables(0).Rows.Count - 1
                 ' first cheking 0 and then 1 in gender.
                 For IntLocGenderTemp = 0 To 1
-                    DSLocWorkingDataSetCheck = Nothing
                     DSLocWorkingDataSetCheck = New DataSet
                     ClsDB_OFFLINE.FunPubGetDataSet(DSLocWorkingDataSetCheck, "Select Count(*) from TblTestReferenceRangesInit Where TestCode = " & IntLocTestCode & " and Gender = " & IntLocGenderTemp & " and RangeCode = " & Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("RangeCode").ToString()) & " and SampleTypeCode = " & Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("SampleTypeCode").ToString()), "")
                     If DSLocWorkingDataSetCheck.Tables(0).Rows(0).Item(0) = 0 Then

@@ -111,7 +111,6 @@ Partial Public Class FrmLoadDefaultPara
                     StrLocTestdts = DSLocXMLData.Tables("T").Rows(RowIndex).Item("TestName")
                     IntLocReagentCode = Val(DSLocXMLData.Tables("T").Rows(RowIndex).Item("ReagentCode"))
 
-                    DsLocTestData = Nothing
                     DsLocTestData = New DataSet
                     'getting the test details
                     ClsDB_OFFLINE.FunPubGetDataSet(DsLocTestData, "Select A.*, B.UnitName from TblTest A Left outer Join TblUnits B On A.UnitCode = B.UnitCode WHERE A.TestValid = 1 And A.TestName = '" & StrLocTestdts.Replace("'", "''") & "'", "")
@@ -120,7 +119,6 @@ Partial Public Class FrmLoadDefaultPara
                         BlnLocTest = True
                     End If
                     'getting the test initialization details 
-                    DsLocTestInitData = Nothing
                     DsLocTestInitData = New DataSet
                     ClsDB_OFFLINE.FunPubGetDataSet(DsLocTestInitData, "Select A.*, B.UnitName from TblTestInit A Left outer Join TblUnits B on A.UnitCode = B.UnitCode WHERE A.TestValid = 1 And A.TestName= '" & StrLocTestdts.Replace("'", "''") & "' And ReagentCode=" & IntLocReagentCode & "", "")
 
@@ -133,7 +131,6 @@ Partial Public Class FrmLoadDefaultPara
                         End If
                         IntLocTestCode = Val(DsLocTestInitData.Tables(0).Rows(0).Item("TestCode").ToString().Trim())
                         FunPubInitTests(False, IntLocTestCode)
-                        DsLocTestData = Nothing
                         DsLocTestData = New DataSet
                         ClsDB_OFFLINE.FunPubGetDataSet(DsLocTestData, "Select A.*, B.UnitName from TblTest A Left outer Join TblUnits B On A.UnitCode = B.UnitCode WHERE A.TestValid = 1 And A.TestName = '" & StrLocTestdts.Replace("'", "''") & "'", "")
                     End If
@@ -722,7 +719,6 @@ Partial Public Class FrmLoadDefaultPara
                                 SqlParamTblTest(44) = New SqlClient.SqlParameter("@SplDiluent", BlnLocSplDiluent)
                                 SqlParamTblTest(45) = New SqlClient.SqlParameter("@WhereTestName", DsLocTestData.Tables(0).Rows(0).Item("TestName").ToString)
                                 SqlParamTblTest(46) = New SqlClient.SqlParameter("@WhereReagentCode", DSLocXMLData.Tables(0).Rows(RowIndex).Item("ReagentCode").ToString)
-                                CheckMsg = ""
                                 CheckMsg = FunPriReturnUpdateSQL(StrLocSQLQuery, "TblTestInit")
                                 If CheckMsg <> "" Then
                                     StrLocSQLQuery = CheckMsg
@@ -839,7 +835,6 @@ Partial Public Class FrmLoadDefaultPara
 
 
                         StrLocRgtQuery = ""
-                        BlnCheck = False
                         BlnCheck = FunPriCheckUtilSTP()
                         If BlnCheck = False Then
                             AbsMsg = Convert.ToString(DSLocXMLData.Tables("T").Rows(RowIndex)("TestName")) & ": Upload Test is Terminated." & "ENC File Not Compliant."

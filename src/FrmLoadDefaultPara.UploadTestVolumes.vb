@@ -121,7 +121,6 @@ Partial Public Class FrmLoadDefaultPara
                 BlnLocIsChanged = False
                 BlnLocIsRecordPresent = False
                 BlnLocIsRecordPresentInInit = False
-                DSLocTestVolume = Nothing
                 DSLocTestVolume = New DataSet()
                 ' The code goes through Val and then CStr, so only a number is placed in the query
                 ' text. For example, " 3 " becomes 3 and a non-numeric code becomes 0.
@@ -132,7 +131,6 @@ Partial Public Class FrmLoadDefaultPara
                 If DSLocTestVolume.Tables(0).Rows(0).Item(0) = 0 Then
                     GoTo Cont
                 Else
-                    DSLocTestVolume = Nothing
                     DSLocTestVolume = New DataSet()
                     ClsDB_OFFLINE.FunPubGetDataSet(DSLocTestVolume, "Select * from TblTestVolumes where TESTcode =" & IntLocTestCode & _
                         " and SampleTypeCode =" & Val(CStr(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("SampleTypeCode").ToString.Trim)), "")
@@ -144,7 +142,6 @@ Partial Public Class FrmLoadDefaultPara
 
                 ' The Init lookup runs for every sample type that exists, whether or not the main
                 ' row was found.
-                DSLocTestVolumeInit = Nothing
                 DSLocTestVolumeInit = New DataSet()
                 ClsDB_OFFLINE.FunPubGetDataSet(DSLocTestVolumeInit, "Select * from TblTestVolumesInit where TESTcode =" & IntLocTestCode & _
                                                " and SampleTypeCode =" & Val(CStr(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("SampleTypeCode").ToString.Trim)), "")
@@ -545,7 +542,6 @@ Partial Public Class FrmLoadDefaultPara
                         ArrLocSqlParam(21) = New SqlParameter("@BytLocDefaultPara", 0)
                         ArrLocSqlParam(22) = New SqlParameter("@BitDilForCalib", Val(DSLocXMLData.Tables("TV").Rows(IntLocSampCount).Item("DilForCalib")))
 
-                        ArrLocCurrentParam = Nothing
                         ArrLocCurrentParam = FunPriReturnCurrentParam("StpInsertTestVolume", ArrLocSqlParam)
 
                         If ArrLocCurrentParam.Length > 0 Then
@@ -579,7 +575,6 @@ Partial Public Class FrmLoadDefaultPara
                     ' inserted whether or not the main record was just added.
                     If BlnLocIsRecordPresentInInit = False Then
                         If IntPriInsertRecordInInit = 1 Then
-                            StrLocSQLStringInit = ""
                             StrLocSQLStringInit = "INSERT INTO TblTestVolumesInit " & _
                              "(TestCode,SampleTypeCode,SampleVolumeNormal,SampleVolumeIncre " & _
                              ",SampleVolumeDecre " & _

@@ -394,14 +394,12 @@ Partial Public Class FrmLoadDefaultPara
                                             End If
 
                                     End Select
-                                    StrLocQuery = ""
                                     StrLocQuery = "SELECT TargetValues FROM TblConsumableTestExpiry where lotcode= " & _
                                         "(Select lotcode from TblConsumableLot where LotNo='" & StrLocLotNo & "' " & _
                                         "and Consumablecode=( SELECT ConsumableCode FROM dbo.TblConsumable WHERE ConsumableValid = " & _
                                         "1 AND ConsumableTypeCode =" + StrLocConsTypeCode + "AND ConsumableName = '" & StrLocConsName & "')) " & _
                                         "and testcode= " & IntLocTestCode & ""
 
-                                    StrLocCheck = ""
                                     StrLocCheck = ClsDB_OFFLINE.FunPubGetSingleField(StrLocQuery)
                                     If (StrLocCheck <> "") Then
                                         FunPriDisplayMessage(StrLocTestName & " : Value not loaded. Value already present.", SEVERITY.Info)
