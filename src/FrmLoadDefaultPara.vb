@@ -68,7 +68,7 @@ Partial Public Class FrmLoadDefaultPara
             Call FunPubDefineConsTypes()
 
             'Initialisation the BackColor properties to handle both 3.5 and 6.1 application
-            tbpUploadCons.BackColor = MyBase.BackColor
+            tbpUploadTest.BackColor = MyBase.BackColor
             tbpUploadCons.BackColor = MyBase.BackColor
 
             lblLogPathInfo.Text = strLogDirectory & "\" & StrLocTestParaLogFileName
