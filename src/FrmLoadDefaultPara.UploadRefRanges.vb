@@ -372,7 +372,7 @@ Partial Public Class FrmLoadDefaultPara
             IntLocCounter3 = 0
             For IntLocCounter3 = 0 To DSLocWorkingDataSet.Tables(0).Rows.Count - 1
                 ' first cheking 0 and then 1 in gender.
-                For IntLocGenderTemp = 0 To 1
+                For IntLocGenderTemp = enumGender.MALE To enumGender.FEMALE
                     DSLocWorkingDataSetCheck = New DataSet
                     ClsDB_OFFLINE.FunPubGetDataSet(DSLocWorkingDataSetCheck, "Select Count(*) from TblTestReferenceRanges Where TestCode = " & IntLocTestCode & " and Gender = " & IntLocGenderTemp & " and RangeCode = " & Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("RangeCode").ToString()) & " and SampleTypeCode = " & Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("SampleTypeCode").ToString()), "")
                     If DSLocWorkingDataSetCheck.Tables(0).Rows(0).Item(0) = 0 Then
@@ -412,7 +412,7 @@ Partial Public Class FrmLoadDefaultPara
             ClsDB_OFFLINE.FunPubGetDataSet(DSLocWorkingDataSet, "Select * from  TblTestReferenceRangesInit where Testcode = " & IntLocTestCode & " and Gender = 9", "")
             For IntLocCounter3 = 0 To DSLocWorkingDataSet.Tables(0).Rows.Count - 1
                 ' first cheking 0 and then 1 in gender.
-                For IntLocGenderTemp = 0 To 1
+                For IntLocGenderTemp = enumGender.MALE To enumGender.FEMALE
                     DSLocWorkingDataSetCheck = New DataSet
                     ClsDB_OFFLINE.FunPubGetDataSet(DSLocWorkingDataSetCheck, "Select Count(*) from TblTestReferenceRangesInit Where TestCode = " & IntLocTestCode & " and Gender = " & IntLocGenderTemp & " and RangeCode = " & Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("RangeCode").ToString()) & " and SampleTypeCode = " & Val(DSLocWorkingDataSet.Tables(0).Rows(IntLocCounter3).Item("SampleTypeCode").ToString()), "")
                     If DSLocWorkingDataSetCheck.Tables(0).Rows(0).Item(0) = 0 Then

@@ -24,7 +24,7 @@ Partial Public Class FrmLoadDefaultPara
     '  Return     : Boolean
     '*****************************************************************
     Private Function FunPriFrmValidateXML(ByRef dtXMLData As DataSet, ByRef BytLocTestRgtCnt As Byte) As Boolean
-        Dim ByteLocRowCnt As Byte = 0
+        Dim ByteLocColCnt As Byte = 0
         Dim BytLocTestParaPosn As Byte = 0
         Dim strLocXMLFieldValue As String = ""
         Dim strLocErrMsg As String = " UPLOAD TEST Invalid data /data missing for field"
@@ -52,9 +52,9 @@ Partial Public Class FrmLoadDefaultPara
             ' BytLocTestParaPosn stays 0, so every lookup below targets that same row. Columns are
             ' handled in table order, so a check that reads another column sees that column's
             ' value as already adjusted only if its column came earlier.
-            For ByteLocRowCnt = 0 To dtXMLData.Tables(0).Columns.Count - 1
-                strLocXMLFieldValue = dtXMLData.Tables(0).Rows(0).Item(ByteLocRowCnt).ToString.Trim
-                strLocFieldName = dtXMLData.Tables(0).Columns(ByteLocRowCnt).ColumnName.Trim
+            For ByteLocColCnt = 0 To dtXMLData.Tables(0).Columns.Count - 1
+                strLocXMLFieldValue = dtXMLData.Tables(0).Rows(0).Item(ByteLocColCnt).ToString.Trim
+                strLocFieldName = dtXMLData.Tables(0).Columns(ByteLocColCnt).ColumnName.Trim
                 Select Case strLocFieldName
                     Case "TestCode"
                     Case "TestName"
@@ -384,7 +384,7 @@ Partial Public Class FrmLoadDefaultPara
 
 
                 End Select
-            Next ByteLocRowCnt
+            Next ByteLocColCnt
             ' Commits the repairs made in the loop, so the row no longer shows them as pending
             ' changes.
             dtXMLData.Tables(0).AcceptChanges()
@@ -491,7 +491,7 @@ Partial Public Class FrmLoadDefaultPara
             ErrorLog(ex, "Upload Test - FunPriFrmvalidateXML", False)
             FunPriDisplayMessage("UPLOAD TEST IS TERMINATED ." & vbCrLf & "Test Parameters data is invalid.", RMessageIcon.Information)
         Finally
-            ByteLocRowCnt = Nothing
+            ByteLocColCnt = Nothing
             BytLocTestParaPosn = Nothing
             strLocXMLFieldValue = Nothing
             strLocErrMsg = Nothing
