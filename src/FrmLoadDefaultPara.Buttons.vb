@@ -38,7 +38,7 @@ Partial Public Class FrmLoadDefaultPara
     Private Sub BtnConsUpload_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim xmlDoc As New XmlDataDocument()
         Dim strConsPath As String = ""
-        Dim strXmlErr As String = ""
+        Dim strXmlRootName As String = ""
         Dim tempExt As String = ""
         Try
 
@@ -95,9 +95,9 @@ Partial Public Class FrmLoadDefaultPara
 
             ' The first element matched by "*" is the document root. "NewDataSet" is the root name
             ' DataSet.WriteXml gives an unnamed DataSet, and any other root is rejected.
-            strXmlErr = xmlDoc.GetElementsByTagName("*").Item(0).Name
+            strXmlRootName = xmlDoc.GetElementsByTagName("*").Item(0).Name
 
-            If strXmlErr = "NewDataSet" Then
+            If strXmlRootName = "NewDataSet" Then
                 ProcessNewConsXMLWithUnit(xmlDoc)
                 Me.Cursor = System.Windows.Forms.Cursors.Default
                 Me.Refresh()
@@ -126,7 +126,7 @@ Partial Public Class FrmLoadDefaultPara
 
             'release variable
             xmlDoc = Nothing
-            strXmlErr = Nothing
+            strXmlRootName = Nothing
             ' This is re-enabled here because every early exit after the dialog leaves through
             ' this Finally.
             BtnExit.Enabled = True

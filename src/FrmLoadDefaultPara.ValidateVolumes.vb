@@ -36,7 +36,7 @@ Partial Public Class FrmLoadDefaultPara
             Dim StrLocSampleTypeCode As String = ""
             Dim BlnLocAutorerunVlue As Boolean = False
 
-            Dim ReactionVolumeMax As Byte
+            Dim SampleVolumeMax As Byte
 
             Dim strMessage As String   'Declaring a variable (strMessage) of type string
             strMessage = "Upload Test is Terminated."
@@ -353,16 +353,16 @@ Partial Public Class FrmLoadDefaultPara
 
                 'Validating SampleVolumeMin 
 
-                ReactionVolumeMax = CommonMod.ObjPubStructSysParameter.IntPubSampleVolMax
+                SampleVolumeMax = CommonMod.ObjPubStructSysParameter.IntPubSampleVolMax
 
                 If DouLocDiluRatioNormal > 1 Then
-                    ReactionVolumeMax = CommonMod.ObjPubStructSysParameter.IntPubSampleVolMaxDil
+                    SampleVolumeMax = CommonMod.ObjPubStructSysParameter.IntPubSampleVolMaxDil
                 End If
 
                 ' The last clause tests the tenths digit. For example, 2.5 formats as "02.5", the
                 ' text after "." is "5", and that 5 must be a multiple of the step read from
                 ' StrAspirationVolume starting at its third character.
-                If (Val(DouLocSmplVolNormal) < CommonMod.ObjPubStructSysParameter.IntPubSampleVolMin) Or (Val(DouLocSmplVolNormal) > ReactionVolumeMax) Or (Val(Mid(Format(Val(DouLocSmplVolNormal), "00.0"), InStr(Format(Val(DouLocSmplVolNormal), "00.0"), ".") + 1)) Mod Val(Mid(CommonMod.ObjPubStructSysParameter.StrAspirationVolume, 3)) <> 0) Then
+                If (Val(DouLocSmplVolNormal) < CommonMod.ObjPubStructSysParameter.IntPubSampleVolMin) Or (Val(DouLocSmplVolNormal) > SampleVolumeMax) Or (Val(Mid(Format(Val(DouLocSmplVolNormal), "00.0"), InStr(Format(Val(DouLocSmplVolNormal), "00.0"), ".") + 1)) Mod Val(Mid(CommonMod.ObjPubStructSysParameter.StrAspirationVolume, 3)) <> 0) Then
                     FunPriDisplayMessage(strValidityMsgTop & "DilRatioNormal", ERROR_MESSAGE)
                     BlnLocFlgReturn = ProperData
                     Exit Function
@@ -371,13 +371,13 @@ Partial Public Class FrmLoadDefaultPara
                 'Validate SampleVolumeIncrease
                 If DouLocSmplVolIncre > 0 Or BlnLocAutorerunVlue Then
 
-                    ReactionVolumeMax = CommonMod.ObjPubStructSysParameter.IntPubSampleVolMax
+                    SampleVolumeMax = CommonMod.ObjPubStructSysParameter.IntPubSampleVolMax
 
                     If DouLocDiluRatioIncre > 1 Then
-                        ReactionVolumeMax = CommonMod.ObjPubStructSysParameter.IntPubSampleVolMaxDil
+                        SampleVolumeMax = CommonMod.ObjPubStructSysParameter.IntPubSampleVolMaxDil
                     End If
 
-                    If (Val(DouLocSmplVolIncre) < CommonMod.ObjPubStructSysParameter.IntPubSampleVolMin) Or (Val(DouLocSmplVolIncre) > ReactionVolumeMax) Or (Val(Mid(Format(Val(DouLocSmplVolIncre), "00.0"), InStr(Format(Val(DouLocSmplVolIncre), "00.0"), ".") + 1)) Mod Val(Mid(CommonMod.ObjPubStructSysParameter.StrAspirationVolume, 3)) <> 0) Then
+                    If (Val(DouLocSmplVolIncre) < CommonMod.ObjPubStructSysParameter.IntPubSampleVolMin) Or (Val(DouLocSmplVolIncre) > SampleVolumeMax) Or (Val(Mid(Format(Val(DouLocSmplVolIncre), "00.0"), InStr(Format(Val(DouLocSmplVolIncre), "00.0"), ".") + 1)) Mod Val(Mid(CommonMod.ObjPubStructSysParameter.StrAspirationVolume, 3)) <> 0) Then
                         FunPriDisplayMessage(strValidityMsgTop & "DilRatioIncrease", ERROR_MESSAGE)
                         BlnLocFlgReturn = ProperData
                         Exit Function
@@ -387,13 +387,13 @@ Partial Public Class FrmLoadDefaultPara
                 'Validate SampleVolumeDecrease
                 If DouLocSmplVolDecre > 0 Or BlnLocAutorerunVlue Then
 
-                    ReactionVolumeMax = CommonMod.ObjPubStructSysParameter.IntPubSampleVolMax
+                    SampleVolumeMax = CommonMod.ObjPubStructSysParameter.IntPubSampleVolMax
 
                     If DouLocDiluRatioDecre > 1 Then
-                        ReactionVolumeMax = CommonMod.ObjPubStructSysParameter.IntPubSampleVolMaxDil
+                        SampleVolumeMax = CommonMod.ObjPubStructSysParameter.IntPubSampleVolMaxDil
                     End If
 
-                    If (Val(DouLocSmplVolDecre) < CommonMod.ObjPubStructSysParameter.IntPubSampleVolMin) Or (Val(DouLocSmplVolDecre) > ReactionVolumeMax) Or (Val(Mid(Format(Val(DouLocSmplVolDecre), "00.0"), InStr(Format(Val(DouLocSmplVolDecre), "00.0"), ".") + 1)) Mod Val(Mid(CommonMod.ObjPubStructSysParameter.StrAspirationVolume, 3)) <> 0) Then
+                    If (Val(DouLocSmplVolDecre) < CommonMod.ObjPubStructSysParameter.IntPubSampleVolMin) Or (Val(DouLocSmplVolDecre) > SampleVolumeMax) Or (Val(Mid(Format(Val(DouLocSmplVolDecre), "00.0"), InStr(Format(Val(DouLocSmplVolDecre), "00.0"), ".") + 1)) Mod Val(Mid(CommonMod.ObjPubStructSysParameter.StrAspirationVolume, 3)) <> 0) Then
                         FunPriDisplayMessage(strValidityMsgTop & "DilRatioDecrease", ERROR_MESSAGE)
                         BlnLocFlgReturn = ProperData
                         Exit Function
@@ -411,11 +411,11 @@ Partial Public Class FrmLoadDefaultPara
                 End If
 
                 'Validating Total Reaction Volume                
-                Dim locIntDispensingVolume As Byte
+                Dim locIntDispensingCycle As Byte
                 ' For two-reagent tests on instruments other than XL640, with method code 2 or 4
                 ' and M1End below this cycle value, R2 is left out of the total reaction volume.
                 ' This uses the system instrument ID, not the file's.
-                locIntDispensingVolume = IIf(ObjPubStructSysParameter.IntPubInstrumentId = EnuInstrumentId.XL1000, 19, ObjPubStructSysParameter.IntPubR2DispensingCycle)
+                locIntDispensingCycle = IIf(ObjPubStructSysParameter.IntPubInstrumentId = EnuInstrumentId.XL1000, 19, ObjPubStructSysParameter.IntPubR2DispensingCycle)
                 ' The total counts only the normal sample volume plus the reagents. A reagent
                 ' count outside 1 to 4 leaves it at 0, which then fails the minimum unless that
                 ' minimum is 0.
@@ -427,7 +427,7 @@ Partial Public Class FrmLoadDefaultPara
                         If ObjPubStructSysParameter.IntPubInstrumentId = EnuInstrumentId.XL640 Then
                             locDouReacVolme = DouLocSmplVolNormal + dtXMLData.Tables(1).Rows(intLocRowCounter).Item("Reagent1Volume") + dtXMLData.Tables(1).Rows(intLocRowCounter).Item("Reagent2Volume")
                         Else
-                            If ((dtXMLData.Tables(0).Rows(0).Item("MethodCode") = 2 Or dtXMLData.Tables(0).Rows(0).Item("MethodCode") = 4) And dtXMLData.Tables(0).Rows(0).Item("M1End") < locIntDispensingVolume) Then
+                            If ((dtXMLData.Tables(0).Rows(0).Item("MethodCode") = 2 Or dtXMLData.Tables(0).Rows(0).Item("MethodCode") = 4) And dtXMLData.Tables(0).Rows(0).Item("M1End") < locIntDispensingCycle) Then
                                 locDouReacVolme = DouLocSmplVolNormal + dtXMLData.Tables(1).Rows(intLocRowCounter).Item("Reagent1Volume")
                             Else
                                 locDouReacVolme = DouLocSmplVolNormal + dtXMLData.Tables(1).Rows(intLocRowCounter).Item("Reagent1Volume") + dtXMLData.Tables(1).Rows(intLocRowCounter).Item("Reagent2Volume")

@@ -131,7 +131,7 @@ Partial Public Class FrmLoadDefaultPara
         Dim LocdblSDVal As Double
         Dim LocdbCVal As Double
 
-        Dim ShtErr As Short
+        Dim ShtLocCtrlLevel As Short
         Dim LocnodeRead As System.Xml.XmlNodeReader = New System.Xml.XmlNodeReader(xmldoc)
         Dim StrLocLotNo As String
         Dim StrLocConsName As String
@@ -168,7 +168,7 @@ Partial Public Class FrmLoadDefaultPara
 
             StrLocTestCodes = ""
 
-            ShtErr = 0
+            ShtLocCtrlLevel = 0
             LocdblSDVal = 0
             LocdbCVal = 0
 
@@ -321,15 +321,15 @@ Partial Public Class FrmLoadDefaultPara
                                     End If
 
                                     'Validate Control Level
-                                    ShtErr = CType(Val(DsLocal.Tables(0).Rows(i)("ControlLevel").Trim), Short)
-                                    If Not (ShtErr = 0 Or _
-                                            ShtErr = 1 Or _
-                                            ShtErr = 2 Or _
-                                            ShtErr = 3 Or _
-                                            ShtErr = 5) Then
+                                    ShtLocCtrlLevel = CType(Val(DsLocal.Tables(0).Rows(i)("ControlLevel").Trim), Short)
+                                    If Not (ShtLocCtrlLevel = 0 Or _
+                                            ShtLocCtrlLevel = 1 Or _
+                                            ShtLocCtrlLevel = 2 Or _
+                                            ShtLocCtrlLevel = 3 Or _
+                                            ShtLocCtrlLevel = 5) Then
 
                                         'Control Level has only these values 0,1,2,3,5
-                                        FunPriDisplayMessage(StrLocTestName & " : Value not loaded. Control Level " & Convert.ToString(ShtErr) & " is Not Valid.", SEVERITY.Info)
+                                        FunPriDisplayMessage(StrLocTestName & " : Value not loaded. Control Level " & Convert.ToString(ShtLocCtrlLevel) & " is Not Valid.", SEVERITY.Info)
                                         GoTo loopNext
                                     End If
 
@@ -418,7 +418,7 @@ Partial Public Class FrmLoadDefaultPara
                                         LOC_STP_PARA(6) = New SqlClient.SqlParameter("@StrLocTargetValue", Format(Val(StrLocConvValue), "0.000"))
                                         LOC_STP_PARA(7) = New SqlClient.SqlParameter("@StrLocSD", LocdblSDVal)
                                         LOC_STP_PARA(8) = New SqlClient.SqlParameter("@StrLocCV", LocdbCVal)
-                                        LOC_STP_PARA(9) = New SqlClient.SqlParameter("@IntLocCtrLvl", Val(ShtErr))
+                                        LOC_STP_PARA(9) = New SqlClient.SqlParameter("@IntLocCtrLvl", Val(ShtLocCtrlLevel))
                                         LOC_STP_PARA(10) = New SqlClient.SqlParameter("@IntLocPersonTypeCode", IntPubPersonCode)
                                         LOC_STP_PARA(11) = New SqlClient.SqlParameter("@IntLocErr", SqlDbType.Int, -1)
                                         LOC_STP_PARA(11).Direction = ParameterDirection.Output
@@ -453,7 +453,7 @@ loopNext:
                         StrLocMFG = ""
                         StrLocLotNo = ""
                         StrLocExpDt = ""
-                        ShtErr = 0
+                        ShtLocCtrlLevel = 0
                         StrLocConvUnit = ""
                         StrLocSIUnit = ""
                         StrLocConvValue = ""
@@ -478,7 +478,7 @@ loopNext:
         Finally
             xmldoc = Nothing
             LOC_STP_PARA = Nothing
-            ShtErr = 0
+            ShtLocCtrlLevel = 0
 
             IntLocTestCode = 0
             IntLocConsTypeCode = 0
